@@ -504,7 +504,7 @@ Public Class InternetConnectionSharing
             Dim allNetworkInterfaces As NetworkInterface() = NetworkInterface.GetAllNetworkInterfaces()
             Dim privateNetwork As NetworkInterface = Nothing
 
-            For Each net In allNetworkInterfaces
+            For Each net As NetworkInterface In allNetworkInterfaces
                 If net.Id = homeGuid Then
                     privateNetwork = net
                     Exit For

@@ -80,7 +80,7 @@ Partial Public Class ConnectingWindow
             mainWindowObject.transitionerSlideSettingWindow.TextBoxProxyUsername.Text = mainWindowObject.pingReductionEngine.configuredProxySetting.username
             mainWindowObject.transitionerSlideSettingWindow.PasswordBoxProxyPassword.Password = mainWindowObject.pingReductionEngine.configuredProxySetting.password
             ' The proxy checkbox is checked for every proxy type except None.
-            mainWindowObject.transitionerSlideSettingWindow.CheckBoxUseProxy.IsChecked = (mainWindowObject.pingReductionEngine.configuredProxySetting.type <> Utilities.ConnectionProxyType.None)
+            mainWindowObject.transitionerSlideSettingWindow.CheckBoxUseProxy.IsChecked = (mainWindowObject.pingReductionEngine.configuredProxySetting.type <> ProxySettingType.NO_PROXY)
             'set /show username and password fields
             DialogHostConnectionStatus.IsOpen = False
             ' The passphrase panel is hidden and the connection panel shown only after the
@@ -213,17 +213,17 @@ Partial Public Class ConnectingWindow
                 ' PathTooLongException and DirectoryNotFoundException derive from IOException, and
                 ' ArgumentNullException derives from ArgumentException. Each subtype must be
                 ' tested before its base type, or its own branch is never reached.
-                If TypeOf ex Is UnauthorizedAccessException Or TypeOf ex Is Security.SecurityException Then
+                If TypeOf ex Is UnauthorizedAccessException Or TypeOf ex Is System.Security.SecurityException Then
                     'access denied
                     mainWindowObject.pingReductionEngine.Log(GlobalVariables.errorDic(Utilities.SoftErrorType.AppSettingWriteAccessDenied) & " | " & ex.ToString)
                     MsgBox(GlobalVariablesFa.errorDic(Utilities.SoftErrorType.AppSettingWriteAccessDenied), MsgBoxStyle.Critical, "خطا")
-                    Threading.Thread.Sleep(200)
+                    Thread.Sleep(200)
 
                 ElseIf TypeOf ex Is DirectoryNotFoundException Then
                     'try to create a new directory
                     mainWindowObject.pingReductionEngine.Log(GlobalVariables.errorDic(Utilities.SoftErrorType.UnlockAppDirectoryNotFound) & " | " & ex.ToString)
                     Directory.CreateDirectory(AppDomain.CurrentDomain.BaseDirectory & Path.DirectorySeparatorChar)
-                    Threading.Thread.Sleep(200)
+                    Thread.Sleep(200)
 
                 ElseIf TypeOf ex Is PathTooLongException Then
                     mainWindowObject.pingReductionEngine.Log(GlobalVariables.errorDic(Utilities.SoftErrorType.UnlockAppCausedFullFillPath) & " | " & ex.ToString)
@@ -275,7 +275,7 @@ Partial Public Class ConnectingWindow
     ''' <summary>
     ''' Turbo Mode on means NoUdpAcceleration is set to false in the account's .cfg file.
     ''' </summary>
-    Private Sub ToggleButtonTurboMode_Checked(sender As Object, e As RoutedEventArgs)
+    Private Sub ToggleButtonTurboMode_Checked(sender As Object, e As RoutedEventArgs) Handles ToggleButtonTurboMode.Checked
         'notify vpn engine to enable TurboMode setting
         Try
             Dim SettingFileName = GetAppPath(mainWindowObject.pingReductionEngine.configuredAccountSetting.settingName, ".cfg")
@@ -318,7 +318,7 @@ Partial Public Class ConnectingWindow
         End Try
     End Sub
 
-    Private Sub ToggleButtonTurboMode_UnChecked(sender As Object, e As RoutedEventArgs)
+    Private Sub ToggleButtonTurboMode_UnChecked(sender As Object, e As RoutedEventArgs) Handles ToggleButtonTurboMode.Unchecked
         'notify vpn engine to disable TurboMode setting
         Try
             Dim SettingFileName = GetAppPath(mainWindowObject.pingReductionEngine.configuredAccountSetting.settingName, ".cfg")
@@ -356,7 +356,7 @@ Partial Public Class ConnectingWindow
             DialogHostConnectionStatus.IsOpen = True
         End Try
     End Sub
-    Private Sub ButtonHelpTurboMode_Click(sender As Object, e As RoutedEventArgs)
+    Private Sub ButtonHelpTurboMode_Click(sender As Object, e As RoutedEventArgs) Handles ButtonHelpTurboMode.Click
         'show guide for turbo mode option
         GridConnectionStatus.Visibility = Visibility.Collapsed
         GridTurboModeInfo.Visibility = Visibility.Visible
@@ -381,7 +381,7 @@ Partial Public Class ConnectingWindow
             Mouse.OverrideCursor = Nothing
         End Try
     End Sub
-    Private Sub ButtonHelpRegionChange_Click(sender As Object, e As RoutedEventArgs)
+    Private Sub ButtonHelpRegionChange_Click(sender As Object, e As RoutedEventArgs) Handles ButtonHelpRegionChange.Click
         'show guide for region change option
         GridConnectionStatus.Visibility = Visibility.Collapsed
         GridRegionChangeInfo.Visibility = Visibility.Visible
