@@ -719,7 +719,7 @@ Public Class InternetConnectionSharing
     ''' process's own rights. sc, netsh and service changes need the application to be elevated
     ''' already.
     ''' </summary>
-    Private Sub ShellProcessStart(filename As String, Optional args As String = "", Optional waitForExit As Boolean = True)
+    Friend Shared Sub ShellProcessStart(filename As String, Optional args As String = "", Optional waitForExit As Boolean = True)
 
         Dim process As Process = New Process()
         process.StartInfo.FileName = filename
@@ -742,7 +742,7 @@ Public Class InternetConnectionSharing
 
     End Sub
 
-    Private Sub Log(logMessage As String)
+    Friend Shared Sub Log(logMessage As String)
 
         ' Writes on a separate thread so callers do not block on the file. It retries every 30 ms
         ' on failure and gives up after six attempts (i = 0 to 5).
