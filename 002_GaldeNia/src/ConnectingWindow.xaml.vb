@@ -186,5 +186,61 @@ Partial Public Class ConnectingWindow
     Friend WithEvents IconPackLock As MaterialDesignThemes.Wpf.PackIcon
     Friend WithEvents GridNetworkType As System.Windows.Controls.Grid
     Friend WithEvents ComboBoxNetworkType As System.Windows.Controls.ComboBox
+    Friend WithEvents ComboBoxRoute As System.Windows.Controls.ComboBox
+    Friend WithEvents TextBlockConnectingUsename As System.Windows.Controls.TextBlock
+    Friend WithEvents TextBoxConnectingUsename As System.Windows.Controls.TextBox
+    Friend WithEvents TextBlockConnectingPassword As System.Windows.Controls.TextBlock
+    Friend WithEvents PasswordBoxConnectingPassword As System.Windows.Controls.PasswordBox
+    Friend WithEvents CheckBoxRememberMe As System.Windows.Controls.CheckBox
+    Friend WithEvents ButtonHelpConnectionType As System.Windows.Controls.Button
+    Friend WithEvents ButtonHelpInternalPing As System.Windows.Controls.Button
+    Friend WithEvents TextBlockPrimaryDNSNameBypassSancField As System.Windows.Controls.TextBlock
+    Friend WithEvents TextBlockPrimaryDNSNameConsoleField As System.Windows.Controls.TextBlock
+    Friend WithEvents TextBlockSecondaryDNSNameConsoleField As System.Windows.Controls.TextBlock
+    Friend WithEvents ButtonHelpTurboMode As System.Windows.Controls.Button
+    Friend WithEvents ToggleButtonTurboMode As System.Windows.Controls.Primitives.ToggleButton
+    Friend WithEvents TextBlockRegionChange As System.Windows.Controls.TextBlock
+    Friend WithEvents ToggleButtonRegionChange As System.Windows.Controls.Primitives.ToggleButton
+    Friend WithEvents ButtonHelpRegionChange As System.Windows.Controls.Button
+    Friend WithEvents TextBlockConsole As System.Windows.Controls.TextBlock
+    Friend WithEvents ToggleButtonConsole As System.Windows.Controls.Primitives.ToggleButton
+    Friend WithEvents TextBlockStreamMode As System.Windows.Controls.TextBlock
+    Friend WithEvents ToggleButtonStreamMode As System.Windows.Controls.Primitives.ToggleButton
+    Friend WithEvents ButtonHelpStreamerMode As System.Windows.Controls.Button
+    Friend WithEvents ButtonProxySettings As System.Windows.Controls.Button
+    Friend WithEvents ButtonConnect As System.Windows.Controls.Button
+
+    Public Sub New()
+        InitializeComponent()
+    End Sub
+
+    ''' <summary>
+    ''' Loads ConnectingWindow.xaml as this control's content and joins the fields to its elements.
+    ''' </summary>
+    Public Sub InitializeComponent() Implements System.Windows.Markup.IComponentConnector.InitializeComponent
+        Dim view As Object = System.Windows.Application.LoadComponent(New System.Uri("/GaldeNia;component/ConnectingWindow.xaml", System.UriKind.Relative))
+        Me.Content = view
+        Me.Connect(0, view)
+    End Sub
+
+    ''' <summary>
+    ''' Assigns each WithEvents field the element of the view (target) that has its name, which
+    ''' attaches the field's Handles clauses, and keeps each TextBlock's first text for
+    ''' TextBlockNameToText.
+    ''' </summary>
+    Sub Connect(ByVal connectionId As Integer, ByVal target As Object) Implements System.Windows.Markup.IComponentConnector.Connect
+        Dim view As System.Windows.FrameworkElement = CType(target, System.Windows.FrameworkElement)
+        For Each field As System.Reflection.PropertyInfo In GetType(ConnectingWindow).GetProperties(System.Reflection.BindingFlags.Instance Or System.Reflection.BindingFlags.NonPublic Or System.Reflection.BindingFlags.DeclaredOnly)
+            Dim element As Object = view.FindName(field.Name)
+            If element IsNot Nothing AndAlso field.PropertyType.IsInstanceOfType(element) Then
+                field.SetValue(Me, element)
+                If TypeOf element Is System.Windows.Controls.TextBlock Then
+                    viewTexts(field.Name) = CType(element, System.Windows.Controls.TextBlock).Text
+                End If
+            End If
+        Next
+    End Sub
+
+    Private viewTexts As New Dictionary(Of String, String)
 
 End Class

@@ -457,4 +457,484 @@ Partial Public Class ConnectingWindow
         message:=GlobalVariables.errorDic(Utilities.SoftErrorType.AppExecutableNotFound) & "  " & SettingFileName)
         End If
     End Function
+
+    Private Property mainWindowObject As MainWindow
+    ''' <summary>
+    ''' True once a passphrase has opened the settings in this run.
+    ''' </summary>
+    Public Property AppUnlocked As Boolean = False
+    Public Property appLockPassphrase As String = ""
+    Private connectCancelled As Boolean
+    Private messageLink As String = ""
+    Private serverMessages As New List(Of AppMessage)
+    Private serverMessageIndex As Integer
+    Private internetConnectionSharing As InternetConnectionSharing
+    Private consoleNics As New List(Of NetworkAdaptor)
+    Private consoleShared As Boolean
+
+    Public Sub ImportEngine(ByRef mainWindowObject As MainWindow)
+        Me.mainWindowObject = mainWindowObject
+    End Sub
+
+    ''' <summary>
+    ''' The text the named TextBlock had in the view.
+    ''' </summary>
+    Public Function TextBlockNameToText(name As String) As String
+        Return viewTexts(name)
+    End Function
+
+    ''' <summary>
+    ''' Fills the route picker with the engine's servers and selects the one with routeId, or the
+    ''' first when none has it; choosing a route sets routeId.
+    ''' </summary>
+    Public Sub PopulateRoutePicker(routeId As Integer)
+        ComboBoxRoute.ItemsSource = mainWindowObject.pingReductionEngine.serverList
+        ComboBoxRoute.SelectedItem = mainWindowObject.pingReductionEngine.serverList.FirstOrDefault(Function(server) server.id = routeId)
+        If ComboBoxRoute.SelectedItem Is Nothing Then ComboBoxRoute.SelectedIndex = 0
+    End Sub
+
+    Private Sub ComboBoxRoute_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles ComboBoxRoute.SelectionChanged
+        If ComboBoxRoute.SelectedItem IsNot Nothing Then
+            mainWindowObject.pingReductionEngine.configuredAccountSetting.routeId = CType(ComboBoxRoute.SelectedItem, Server).id
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Enters the application with the passphrase. On success the lock's hidden options stay
+    ''' hidden, the toggles show the settings and the admin intro (first start) or the server
+    ''' messages follow; otherwise the passphrase grid shows its error.
+    ''' </summary>
+    Public Sub OpenApplication(passphrase As String)
+        EnterApplication(passphrase)
+        If Not AppUnlocked Then
+            ShowDialogGrid(GridEnterApplication)
+            Return
+        End If
+        Dim setting As AccountSetting = mainWindowObject.pingReductionEngine.configuredAccountSetting
+        If mainWindowObject.AppLocked Then HideLockedOptions()
+        ToggleButtonRegionChange.IsChecked = setting.changeSystemRegion
+        ToggleButtonStreamMode.IsChecked = setting.streamMode
+        ComboBoxNetworkType.SelectedIndex = 0
+        serverMessages = mainWindowObject.pingReductionEngine.appMessageList.Where(Function(message) message.type.ToLower = "InAppBefore".ToLower).ToList()
+        serverMessageIndex = 0
+        If mainWindowObject.pingReductionEngine.firstStart Then
+            ShowDialogGrid(GridAdminTelegramIntro)
+        Else
+            ShowServerMessage()
+        End If
+    End Sub
+
+    Public Sub ShowEnterApplication()
+        TextBlockEnterApplication.Text = TextBlockNameToText("TextBlockEnterApplication")
+        ShowDialogGrid(GridEnterApplication)
+    End Sub
+
+    Public Sub ShowExitApplication()
+        TextBlockExitApplication.Text = TextBlockNameToText("TextBlockExitApplication")
+        PasswordBoxExitApplication.Password = ""
+        ShowDialogGrid(GridExitApplication)
+    End Sub
+
+    ''' <summary>
+    ''' Shows one grid of the dialog, hides the others, and opens or closes the dialog.
+    ''' </summary>
+    Private Sub ShowDialogGrid(grid As Grid, Optional open As Boolean = True)
+        For Each child As UIElement In CType(DialogHostConnectionStatus.DialogContent, Panel).Children
+            child.Visibility = If(child Is grid, Visibility.Visible, Visibility.Collapsed)
+        Next
+        DialogHostConnectionStatus.IsOpen = open
+    End Sub
+
+    ''' <summary>
+    ''' Closes the dialog with GridConnectionStatus as its grid again, as the info grids' Exit
+    ''' handlers do.
+    ''' </summary>
+    Private Sub CloseDialog()
+        TextBlockConnectionStatus.Text = TextBlockNameToText("TextBlockConnectionStatus")
+        ShowDialogGrid(GridConnectionStatus, False)
+    End Sub
+
+    Private Sub ShowMessage(text As String, Optional link As String = "")
+        TextBlockMessage.Text = text
+        messageLink = link
+        ButtonMessageLink.Visibility = If(link = "", Visibility.Collapsed, Visibility.Visible)
+        ButtonMessageConfirm.Visibility = Visibility.Collapsed
+        ButtonMessageOK.Visibility = Visibility.Visible
+        ShowDialogGrid(GridMessage)
+    End Sub
+
+    Private Sub ShowServerMessage()
+        If serverMessageIndex >= serverMessages.Count Then
+            CloseDialog()
+            Return
+        End If
+        Dim message As AppMessage = serverMessages(serverMessageIndex)
+        TextBlockServerMessage.Text = message.title & vbCrLf & vbCrLf & message.text
+        ButtonServerMessageLink.Content = message.buttonTitle
+        ButtonServerMessageLink.Visibility = If(message.link <> "", Visibility.Visible, Visibility.Collapsed)
+        ShowDialogGrid(GridServerMessage)
+    End Sub
+
+    Private Sub OpenLink(link As String)
+        Try 'Change the mouse to a Waiting cursor.
+            Mouse.OverrideCursor = Cursors.AppStarting
+            Process.Start(link)
+        Catch ex As Exception
+            ' The resource cannot be found.
+        Finally 'Don't forget to restore the cursor.
+            Mouse.OverrideCursor = Nothing
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Each of these buttons holds its link in its Tag.
+    ''' </summary>
+    Private Sub LinkButton_Click(sender As Object, e As RoutedEventArgs) Handles ButtonAdminTelegramIntroVisitFaq.Click, ButtonAdminTelegramIntroVisitInstructions.Click, ButtonAdminTelegramIntroVisitArticles.Click, ButtonAdminTelegramIntroVisitAdminTelegram.Click, ButtonAdminTelegramIntroVisitChannelTelegram.Click, ButtonConnectionTypeInfoArticles.Click, ButtonInternalPingInfoArticles.Click, ButtonStreamerModeInfoArticles.Click, ButtonVisitInstructionPS.Click, ButtonVisitInstructionXbox.Click
+        OpenLink(CType(sender, Button).Tag)
+    End Sub
+
+    Private Sub ButtonMessageLink_Click(sender As Object, e As RoutedEventArgs) Handles ButtonMessageLink.Click
+        OpenLink(messageLink)
+    End Sub
+
+    Private Sub ButtonServerMessageLink_Click(sender As Object, e As RoutedEventArgs) Handles ButtonServerMessageLink.Click
+        OpenLink(serverMessages(serverMessageIndex).link)
+    End Sub
+
+    Private Sub ButtonServerMessageOK_Click(sender As Object, e As RoutedEventArgs) Handles ButtonServerMessageOK.Click
+        serverMessageIndex += 1
+        ShowServerMessage()
+    End Sub
+
+    Private Sub ButtonAdminTelegramIntroExit_Click(sender As Object, e As RoutedEventArgs) Handles ButtonAdminTelegramIntroExit.Click
+        ShowServerMessage()
+    End Sub
+
+    Private Sub DialogExit_Click(sender As Object, e As RoutedEventArgs) Handles ButtonMessageOK.Click, ButtonConnectionTypeInfoExit.Click, ButtonInternalPingInfoExit.Click, ButtonStreamerModeInfoExit.Click, ButtonLockExit.Click, ButtonUnlockExit.Click, ButtonExitApplicationExit.Click, ButtonSharingStatusOK.Click
+        CloseDialog()
+    End Sub
+
+    Private Sub ButtonHelpConnectionType_Click(sender As Object, e As RoutedEventArgs) Handles ButtonHelpConnectionType.Click
+        ShowDialogGrid(GridConnectionTypeInfo)
+    End Sub
+
+    Private Sub ButtonHelpInternalPing_Click(sender As Object, e As RoutedEventArgs) Handles ButtonHelpInternalPing.Click
+        ShowDialogGrid(GridInternalPingInfo)
+    End Sub
+
+    Private Sub ButtonHelpStreamerMode_Click(sender As Object, e As RoutedEventArgs) Handles ButtonHelpStreamerMode.Click
+        ShowDialogGrid(GridStreamerModeInfo)
+    End Sub
+
+    Private Sub ButtonEnterApplication_Click(sender As Object, e As RoutedEventArgs) Handles ButtonEnterApplication.Click
+        OpenApplication(PasswordBoxEnterApplication.Password)
+    End Sub
+
+    Private Sub ButtonExitApplication_Click(sender As Object, e As RoutedEventArgs) Handles ButtonExitApplication.Click
+        ExitApplication(PasswordBoxExitApplication.Password)
+    End Sub
+
+    Private Sub ButtonLock_Click(sender As Object, e As RoutedEventArgs) Handles ButtonLock.Click
+        If mainWindowObject.AppLocked Then
+            TextBlockUnlockText.Text = TextBlockNameToText("TextBlockUnlockText")
+            PasswordBoxUnlockPassword.Password = ""
+            ShowDialogGrid(GridUnlock)
+        Else
+            TextBlockLockText.Text = TextBlockNameToText("TextBlockLockText")
+            PasswordBoxLockPassword.Password = ""
+            PasswordBoxLockRepeatPassword.Password = ""
+            ShowDialogGrid(GridLock)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' The inverse of UnlockApplication: app.lock gets a value other than 1278, the settings are
+    ''' saved under the new passphrase, and what UnlockApplication shows is hidden.
+    ''' </summary>
+    Private Sub ButtonLockSetLockPass_Click(sender As Object, e As RoutedEventArgs) Handles ButtonLockSetLockPass.Click
+        Dim passphrase As String = PasswordBoxLockPassword.Password
+        If passphrase.Length < 4 OrElse passphrase <> PasswordBoxLockRepeatPassword.Password Then
+            TextBlockLockText.Text = TextBlockNameToText("TextBlockLockText") & ControlChars.CrLf & ControlChars.CrLf & "رمز عبور و تکرار آن باید یکسان و حداقل 4 حرف/عدد باشند"
+            Return
+        End If
+        Try
+            File.WriteAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "app.lock"), "1")
+            mainWindowObject.pingReductionEngine.SetPassphrase(passphrase)
+            mainWindowObject.pingReductionEngine.SaveSettings(passphrase)
+        Catch ex As Exception
+            mainWindowObject.pingReductionEngine.Log(GlobalVariables.errorDic(Utilities.SoftErrorType.UnknownExceptionError) & " | " & ex.ToString)
+            ShowMessage(GlobalVariablesFa.errorDic(Utilities.SoftErrorType.UnknownExceptionError))
+            Return
+        End Try
+        appLockPassphrase = passphrase
+        HideLockedOptions()
+        mainWindowObject.AppLocked = True
+        IconPackLock.Kind = MaterialDesignThemes.Wpf.PackIconKind.Locked
+        CloseDialog()
+    End Sub
+
+    Private Sub HideLockedOptions()
+        For Each element As UIElement In {TextBlockRegionChange, ToggleButtonRegionChange, ButtonHelpRegionChange, TextBlockConsole, ToggleButtonConsole, TextBlockStreamMode, ToggleButtonStreamMode, ButtonHelpStreamerMode, TextBlockConnectingUsename, TextBoxConnectingUsename, TextBlockConnectingPassword, PasswordBoxConnectingPassword, CheckBoxRememberMe}
+            element.Visibility = Visibility.Collapsed
+        Next
+    End Sub
+
+    Private Sub ButtonUnlockLockPass_Click(sender As Object, e As RoutedEventArgs) Handles ButtonUnlockLockPass.Click
+        Try
+            mainWindowObject.pingReductionEngine.ReadSettings(PasswordBoxUnlockPassword.Password, False)
+        Catch wrongPass As WrongAppPassphrase
+            TextBlockUnlockText.Text = TextBlockNameToText("TextBlockUnlockText") & ControlChars.CrLf & ControlChars.CrLf & "رمز عبور نادرست وارد شده است"
+            Return
+        End Try
+        UnlockApplication()
+        CloseDialog()
+    End Sub
+
+    Private Sub ButtonProxySettings_Click(sender As Object, e As RoutedEventArgs) Handles ButtonProxySettings.Click
+        mainWindowObject.transitionerSlideSettingWindow.RefreshProxySetting()
+        mainWindowObject.TransitionerMainWindow.SelectedIndex = 3
+    End Sub
+
+    Private Sub ButtonConnect_Click(sender As Object, e As RoutedEventArgs) Handles ButtonConnect.Click
+        If TextBoxConnectingUsename.Text = "" OrElse PasswordBoxConnectingPassword.Password = "" Then
+            ShowMessage(GlobalVariablesFa.errorDic(14))
+            Return
+        End If
+        Dim setting As AccountSetting = mainWindowObject.pingReductionEngine.configuredAccountSetting
+        setting.accountUsername = TextBoxConnectingUsename.Text
+        setting.accountPassword = PasswordBoxConnectingPassword.Password
+        setting.rememberUserPass = CheckBoxRememberMe.IsChecked
+        connectCancelled = False
+        CloseDialog()
+        ShowDialogGrid(GridConnectionStatus)
+        Dim t As New Thread(AddressOf ConnectProcedure)
+        t.Start()
+    End Sub
+
+    Private Sub ButtonConnectionStatusCancel_Click(sender As Object, e As RoutedEventArgs) Handles ButtonConnectionStatusCancel.Click
+        connectCancelled = True
+        TextBlockConnectionStatus.Text = "... در حال لغو اتصال"
+    End Sub
+
+    ''' <summary>
+    ''' Connects off the UI thread and waits until the session is established, then moves to the
+    ''' connection status slide. Cancel disconnects instead; a client that is not running is
+    ''' started and the connect retried, as DisconnectProcedure does.
+    ''' </summary>
+    Private Sub ConnectProcedure()
+        Dim engine As PingReductionEngine = mainWindowObject.pingReductionEngine
+        Dim setting As AccountSetting = engine.configuredAccountSetting
+        Do
+            Try
+                engine.ConnectAppAccount()
+                Do Until connectCancelled
+                    setting.sessionStatusInfo = New SessionStatusContainer(engine.GetAppAccountStatus(), setting.sessionStatusInfo)
+                    If setting.sessionStatusInfo.status.Contains("Connection Completed") Then Exit Do
+                    Thread.Sleep(1000)
+                Loop
+                If connectCancelled Then
+                    engine.DisconnectAppAccount(setting.settingName, False, True)
+                    Dispatcher.Invoke(Sub() CloseDialog())
+                Else
+                    mainWindowObject.isConnected = True
+                    Dispatcher.Invoke(Sub()
+                                          CloseDialog()
+                                          mainWindowObject.TransitionerMainWindow.SelectedIndex = 1
+                                          mainWindowObject.transitionerSlideConnnectionStatus.ParallelConnectionCheck()
+                                      End Sub)
+                    mainWindowObject.StartAutomaticUpdate()
+                End If
+            Catch ex As NotRunningException
+                If engine.StartAppProcess() And engine.StartAppService() Then
+                    Thread.Sleep(2000)
+                    Continue Do
+                End If
+                ConnectFailed(4, ex)
+            Catch ex As FileNotFoundException
+                ConnectFailed(7, ex)
+            Catch ex As AccountStatusException
+                ConnectFailed(25, ex)
+            Catch ex As AccountStatusNotConnectedException
+                ConnectFailed(25, ex)
+            Catch ex As Exception
+                ConnectFailed(Utilities.SoftErrorType.UnknownExceptionError, ex)
+            End Try
+            Exit Do
+        Loop
+    End Sub
+
+    Private Sub ConnectFailed(errorKey As Integer, ex As Exception)
+        mainWindowObject.pingReductionEngine.Log(GlobalVariables.errorDic(errorKey) & " | " & ex.ToString)
+        Dispatcher.Invoke(Sub() ShowMessage(GlobalVariablesFa.errorDic(errorKey)))
+    End Sub
+
+    Private Sub ToggleButtonRegionChange_Checked(sender As Object, e As RoutedEventArgs) Handles ToggleButtonRegionChange.Checked, ToggleButtonRegionChange.Unchecked
+        mainWindowObject.pingReductionEngine.configuredAccountSetting.changeSystemRegion = ToggleButtonRegionChange.IsChecked
+    End Sub
+
+    ''' <summary>
+    ''' The toggle shows that a routing mode was chosen for the console; unchecking it clears that
+    ''' choice.
+    ''' </summary>
+    Private Sub ToggleButtonStreamMode_Unchecked(sender As Object, e As RoutedEventArgs) Handles ToggleButtonStreamMode.Unchecked
+        Dim setting As AccountSetting = mainWindowObject.pingReductionEngine.configuredAccountSetting
+        setting.routingMode = 0
+        setting.streamMode = False
+        setting.routingGateWayNicMode1Id = ""
+        setting.routingGateWayNicMode2GaldeNiaId = ""
+        setting.routingGateWayNicMode2StreamId = ""
+    End Sub
+
+    Private Sub ToggleButtonConsole_Checked(sender As Object, e As RoutedEventArgs) Handles ToggleButtonConsole.Checked
+        ShowDialogGrid(GridRoutingGateWayMode)
+    End Sub
+
+    Private Sub ToggleButtonConsole_Unchecked(sender As Object, e As RoutedEventArgs) Handles ToggleButtonConsole.Unchecked
+        If consoleShared Then
+            consoleShared = False
+            Dim internetNicName As String = mainWindowObject.pingReductionEngine.configuredAccountSetting.InternetNicName
+            RunConsoleStep(Sub()
+                               internetConnectionSharing.UnShare(internetNicName)
+                               Dispatcher.Invoke(Sub() CloseDialog())
+                           End Sub)
+        End If
+    End Sub
+
+    Private Sub ComboBoxRoutingGatewayMode_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles ComboBoxRoutingGatewayMode.SelectionChanged
+        ImageGifRoutingGatewayMode1.Visibility = If(ComboBoxRoutingGatewayMode.SelectedIndex = 0, Visibility.Visible, Visibility.Collapsed)
+        ImageGifRoutingGatewayMode2.Visibility = If(ComboBoxRoutingGatewayMode.SelectedIndex = 1, Visibility.Visible, Visibility.Collapsed)
+    End Sub
+
+    Private Sub ConsoleExit_Click(sender As Object, e As RoutedEventArgs) Handles ButtonRoutingGatewayModeExit.Click, ButtonRoutingGateWayNicExitMode1.Click, ButtonRoutingGateWayNicExitMode2GaldeNia.Click, ButtonRoutingGateWayNicExitMode2Stream.Click
+        CloseDialog()
+        ToggleButtonConsole.IsChecked = False
+    End Sub
+
+    ''' <summary>
+    ''' Takes the adapter list before the console is plugged in (IsShared does, and finds the
+    ''' GaldeNia adapter), then asks for the console; a share that already exists is shown as done.
+    ''' </summary>
+    Private Sub ButtonRoutingGatewayModeSelect_Click(sender As Object, e As RoutedEventArgs) Handles ButtonRoutingGatewayModeSelect.Click
+        Dim setting As AccountSetting = mainWindowObject.pingReductionEngine.configuredAccountSetting
+        setting.routingMode = ComboBoxRoutingGatewayMode.SelectedIndex + 1
+        setting.streamMode = True
+        ToggleButtonStreamMode.IsChecked = True
+        RunConsoleStep(Sub()
+                           internetConnectionSharing = New InternetConnectionSharing()
+                           consoleShared = internetConnectionSharing.IsShared()
+                           Dispatcher.Invoke(Sub()
+                                                 If consoleShared Then
+                                                     ShowSharingResult(True)
+                                                 Else
+                                                     ShowMessage("کابل شبکه کنسول را به کامپیوتر وصل کرده و کنسول را روشن کنید" & ControlChars.CrLf & "سپس «تایید» را بزنید")
+                                                     ButtonMessageOK.Visibility = Visibility.Collapsed
+                                                     ButtonMessageConfirm.Visibility = Visibility.Visible
+                                                 End If
+                                             End Sub)
+                       End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' Confirm answers the console question: the adapters are listed again, those whose status
+    ''' changed first, for the routing mode's NIC grid.
+    ''' </summary>
+    Private Sub ButtonMessageConfirm_Click(sender As Object, e As RoutedEventArgs) Handles ButtonMessageConfirm.Click
+        ButtonMessageConfirm.Visibility = Visibility.Collapsed
+        ButtonMessageOK.Visibility = Visibility.Visible
+        Dim routingMode As Integer = mainWindowObject.pingReductionEngine.configuredAccountSetting.routingMode
+        RunConsoleStep(Sub()
+                           internetConnectionSharing.RetrieveNICAfter()
+                           consoleNics = internetConnectionSharing.GetFinalNICList()
+                           Dispatcher.Invoke(Sub()
+                                                 Dim list As ListBox = If(routingMode = 1, ListBoxRoutingGateWayNicMode1, ListBoxRoutingGateWayNicMode2GaldeNia)
+                                                 list.ItemsSource = consoleNics
+                                                 list.SelectedIndex = 0
+                                                 ShowDialogGrid(If(routingMode = 1, GridRoutingGateWayNicMode1, GridRoutingGateWayNicMode2GaldeNia))
+                                             End Sub)
+                       End Sub)
+    End Sub
+
+    Private Sub ButtonRoutingGateWayNicSelectMode1_Click(sender As Object, e As RoutedEventArgs) Handles ButtonRoutingGateWayNicSelectMode1.Click
+        Dim nic As NetworkAdaptor = ListBoxRoutingGateWayNicMode1.SelectedItem
+        If nic Is Nothing Then
+            ConsoleFailed(31, "", Nothing)
+            Return
+        End If
+        mainWindowObject.pingReductionEngine.configuredAccountSetting.routingGateWayNicMode1Id = nic.id
+        ShareConsole(nic)
+    End Sub
+
+    Private Sub ButtonRoutingGateWayNicSelectMode2GaldeNia_Click(sender As Object, e As RoutedEventArgs) Handles ButtonRoutingGateWayNicSelectMode2GaldeNia.Click
+        Dim nic As NetworkAdaptor = ListBoxRoutingGateWayNicMode2GaldeNia.SelectedItem
+        If nic Is Nothing Then
+            ConsoleFailed(31, "", Nothing)
+            Return
+        End If
+        mainWindowObject.pingReductionEngine.configuredAccountSetting.routingGateWayNicMode2GaldeNiaId = nic.id
+        ListBoxRoutingGateWayNicMode2Stream.ItemsSource = consoleNics.Where(Function(other) other IsNot nic).ToList()
+        ListBoxRoutingGateWayNicMode2Stream.SelectedIndex = 0
+        ShowDialogGrid(GridRoutingGateWayNicMode2Stream)
+    End Sub
+
+    Private Sub ButtonRoutingGateWayNicSelectMode2Stream_Click(sender As Object, e As RoutedEventArgs) Handles ButtonRoutingGateWayNicSelectMode2Stream.Click
+        Dim nic As NetworkAdaptor = ListBoxRoutingGateWayNicMode2Stream.SelectedItem
+        If nic Is Nothing Then
+            ConsoleFailed(31, "", Nothing)
+            Return
+        End If
+        mainWindowObject.pingReductionEngine.configuredAccountSetting.routingGateWayNicMode2StreamId = nic.id
+        ShareConsole(ListBoxRoutingGateWayNicMode2GaldeNia.SelectedItem)
+    End Sub
+
+    ''' <summary>
+    ''' Shares the GaldeNia adapter's connection with the console's adapter.
+    ''' </summary>
+    Private Sub ShareConsole(nic As NetworkAdaptor)
+        RunConsoleStep(Sub()
+                           consoleShared = internetConnectionSharing.Share(nic.id, nic.name)
+                           Dispatcher.Invoke(Sub() ShowSharingResult(consoleShared))
+                       End Sub)
+    End Sub
+
+    Private Sub ShowSharingResult(isShared As Boolean)
+        Dim onSuccess As Visibility = If(isShared, Visibility.Visible, Visibility.Collapsed)
+        Dim onFailure As Visibility = If(isShared, Visibility.Collapsed, Visibility.Visible)
+        TextBlockInstruction.Visibility = onSuccess
+        ButtonVisitInstructionPS.Visibility = onSuccess
+        ButtonVisitInstructionXbox.Visibility = onSuccess
+        GridConsoleIPSettingsMode1.Visibility = If(isShared AndAlso mainWindowObject.pingReductionEngine.configuredAccountSetting.routingMode = 1, Visibility.Visible, Visibility.Collapsed)
+        TextBlockConsoleNetFailed.Visibility = onFailure
+        ButtonVisitConsoleNetFailedFaq.Visibility = onFailure
+        ShowDialogGrid(GridSharingStatusInstructions)
+        If Not isShared Then ToggleButtonConsole.IsChecked = False
+    End Sub
+
+    ''' <summary>
+    ''' Runs a console sharing step off the UI thread while GridLoading shows; a sharing error ends
+    ''' the step with its message.
+    ''' </summary>
+    Private Sub RunConsoleStep(work As Action)
+        ShowDialogGrid(GridLoading)
+        Dim t As New Thread(Sub()
+                                Try
+                                    work()
+                                Catch ex As GaldeNiaDriverNotFoundException
+                                    ConsoleFailed(35, "", ex)
+                                Catch ex As MSFrameworkCorruptException
+                                    ConsoleFailed(60, "https://www.helpcenter.example/faq/console_net_fail/", ex)
+                                Catch ex As Exception
+                                    ConsoleFailed(32, "", ex)
+                                End Try
+                            End Sub)
+        t.Start()
+    End Sub
+
+    Private Sub ConsoleFailed(errorKey As Integer, link As String, ex As Exception)
+        mainWindowObject.pingReductionEngine.Log(GlobalVariables.errorDic(errorKey) & " | " & If(ex Is Nothing, "", ex.ToString))
+        Dispatcher.Invoke(Sub()
+                              consoleShared = False
+                              ShowMessage(GlobalVariablesFa.errorDic(errorKey), link)
+                              ToggleButtonConsole.IsChecked = False
+                          End Sub)
+    End Sub
 End Class
