@@ -1,13 +1,13 @@
 Imports System.Net
 
 Public Class AccountSettingTests
-    Private Shared Function Saved(rememberUserPass As Boolean) As AccountSetting
+    Private Shared Function Saved(rememberUserPass As Boolean, routingMode As Integer) As AccountSetting
         Dim setting As New AccountSetting("account", "standard", "")
         setting.accountUsername = "user"
         setting.accountPassword = "pass"
         setting.rememberUserPass = rememberUserPass
         setting.routeId = 3
-        setting.routingMode = 2
+        setting.routingMode = routingMode
         setting.routingGateWayNicMode1Id = "{nic-1}"
         setting.routingGateWayNicMode2GaldeNiaId = "{nic-2}"
         setting.routingGateWayNicMode2StreamId = "{nic-3}"
@@ -18,25 +18,26 @@ Public Class AccountSettingTests
     <Fact>
     Public Sub SettingsOpenUnderTheirPassphraseWithThePasswordOnlyWhenRemembered()
         Dim opened As New AccountSetting("account", "standard", "")
-        opened.OpenFromFile(Saved(True).SaveToFile("passphrase"), "passphrase")
+        opened.OpenFromFile(Saved(True, 1).SaveToFile("passphrase"), "passphrase")
         Assert.Equal("user", opened.accountUsername)
         Assert.Equal("pass", opened.accountPassword)
         Assert.True(opened.rememberUserPass)
         Assert.Equal(3, opened.routeId)
-        Assert.Equal(2, opened.routingMode)
+        Assert.Equal(1, opened.routingMode)
         Assert.True(opened.streamMode)
         Assert.Equal({"{nic-1}", "{nic-2}", "{nic-3}"}, {opened.routingGateWayNicMode1Id, opened.routingGateWayNicMode2GaldeNiaId, opened.routingGateWayNicMode2StreamId})
         Assert.False(opened.changeSystemRegion)
 
-        opened.OpenFromFile(Saved(False).SaveToFile("passphrase"), "passphrase")
+        opened.OpenFromFile(Saved(False, 0).SaveToFile("passphrase"), "passphrase")
         Assert.Equal("user", opened.accountUsername)
         Assert.Equal("", opened.accountPassword)
+        Assert.False(opened.streamMode)
     End Sub
 
     <Fact>
     Public Sub AWrongPassphraseOrTextThatIsNotBase64IsAWrongAppPassphrase()
         Dim opened As New AccountSetting("account", "standard", "")
-        Assert.Throws(Of WrongAppPassphrase)(Sub() opened.OpenFromFile(Saved(True).SaveToFile("passphrase"), "other"))
+        Assert.Throws(Of WrongAppPassphrase)(Sub() opened.OpenFromFile(Saved(True, 0).SaveToFile("passphrase"), "other"))
         Assert.Throws(Of WrongAppPassphrase)(Sub() opened.OpenFromFile("not Base64!", "passphrase"))
     End Sub
 

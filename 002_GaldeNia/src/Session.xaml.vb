@@ -855,21 +855,15 @@ Partial Public Class ConnectingWindow
     End Sub
 
     Private Sub ButtonRoutingGateWayNicSelectMode1_Click(sender As Object, e As RoutedEventArgs) Handles ButtonRoutingGateWayNicSelectMode1.Click
-        Dim nic As NetworkAdaptor = ListBoxRoutingGateWayNicMode1.SelectedItem
-        If nic Is Nothing Then
-            ConsoleFailed(31, "", Nothing)
-            Return
-        End If
+        Dim nic As NetworkAdaptor = ChosenNic(ListBoxRoutingGateWayNicMode1)
+        If nic Is Nothing Then Return
         mainWindowObject.pingReductionEngine.configuredAccountSetting.routingGateWayNicMode1Id = nic.id
         ShareConsole(nic)
     End Sub
 
     Private Sub ButtonRoutingGateWayNicSelectMode2GaldeNia_Click(sender As Object, e As RoutedEventArgs) Handles ButtonRoutingGateWayNicSelectMode2GaldeNia.Click
-        Dim nic As NetworkAdaptor = ListBoxRoutingGateWayNicMode2GaldeNia.SelectedItem
-        If nic Is Nothing Then
-            ConsoleFailed(31, "", Nothing)
-            Return
-        End If
+        Dim nic As NetworkAdaptor = ChosenNic(ListBoxRoutingGateWayNicMode2GaldeNia)
+        If nic Is Nothing Then Return
         mainWindowObject.pingReductionEngine.configuredAccountSetting.routingGateWayNicMode2GaldeNiaId = nic.id
         ListBoxRoutingGateWayNicMode2Stream.ItemsSource = consoleNics.Where(Function(other) other IsNot nic).ToList()
         ListBoxRoutingGateWayNicMode2Stream.SelectedIndex = 0
@@ -877,14 +871,19 @@ Partial Public Class ConnectingWindow
     End Sub
 
     Private Sub ButtonRoutingGateWayNicSelectMode2Stream_Click(sender As Object, e As RoutedEventArgs) Handles ButtonRoutingGateWayNicSelectMode2Stream.Click
-        Dim nic As NetworkAdaptor = ListBoxRoutingGateWayNicMode2Stream.SelectedItem
-        If nic Is Nothing Then
-            ConsoleFailed(31, "", Nothing)
-            Return
-        End If
+        Dim nic As NetworkAdaptor = ChosenNic(ListBoxRoutingGateWayNicMode2Stream)
+        If nic Is Nothing Then Return
         mainWindowObject.pingReductionEngine.configuredAccountSetting.routingGateWayNicMode2StreamId = nic.id
         ShareConsole(ListBoxRoutingGateWayNicMode2GaldeNia.SelectedItem)
     End Sub
+
+    ''' <summary>
+    ''' The adapter chosen in the list; Nothing, after error 31, when there is none.
+    ''' </summary>
+    Private Function ChosenNic(list As ListBox) As NetworkAdaptor
+        If list.SelectedItem Is Nothing Then ConsoleFailed(31, "", Nothing)
+        Return list.SelectedItem
+    End Function
 
     ''' <summary>
     ''' Shares the GaldeNia adapter's connection with the console's adapter.
