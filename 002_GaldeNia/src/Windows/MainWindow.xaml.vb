@@ -83,8 +83,11 @@ Class MainWindow
                                       transitionerSlideSessionStatus.SetConnectionStatus()
                                   End Sub)
             Catch ex As Exception When TypeOf ex Is AccountStatusNotConnectedException OrElse TypeOf ex Is NotRunningException
-                StopAutomaticUpdate()
-                transitionerSlideConnnectionStatus.DisconnectProcedure(False)
+                ' Unless a disconnect already stopped this loop.
+                If generation = updateGeneration Then
+                    StopAutomaticUpdate()
+                    transitionerSlideConnnectionStatus.DisconnectProcedure(False)
+                End If
                 Return
             Catch ex As Exception When TypeOf ex Is AccountStatusException OrElse TypeOf ex Is InvalidCastException
                 pingReductionEngine.Log(errorDic(21) & " | " & ex.ToString)
