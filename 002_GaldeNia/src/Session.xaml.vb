@@ -96,7 +96,7 @@ Partial Public Class ConnectingWindow
                 PasswordBoxConnectingPassword.Visibility = Visibility.Collapsed
                 CheckBoxRememberMe.Visibility = Visibility.Collapsed
                 mainWindowObject.AppLocked = True
-                IconPackLock.Kind = MaterialDesignThemes.Wpf.PackIconKind.Locked
+                IconPackLock.Kind = MaterialDesignThemes.Wpf.PackIconKind.Lock
             Else
                 TextBlockConnectingUsename.Visibility = Visibility.Visible
                 TextBoxConnectingUsename.Visibility = Visibility.Visible
@@ -669,7 +669,7 @@ Partial Public Class ConnectingWindow
         appLockPassphrase = passphrase
         HideLockedOptions()
         mainWindowObject.AppLocked = True
-        IconPackLock.Kind = MaterialDesignThemes.Wpf.PackIconKind.Locked
+        IconPackLock.Kind = MaterialDesignThemes.Wpf.PackIconKind.Lock
         CloseDialog()
     End Sub
 

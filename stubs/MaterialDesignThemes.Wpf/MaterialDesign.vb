@@ -58,7 +58,7 @@ Public Enum PackIconKind
     CheckNetwork
     CloseNetwork
     QuestionNetwork
-    Locked
+    Lock
     LockOpenOutline
     Rocket
 End Enum
