@@ -610,8 +610,15 @@ Partial Public Class ConnectingWindow
         ShowServerMessage()
     End Sub
 
-    Private Sub DialogExit_Click(sender As Object, e As RoutedEventArgs) Handles ButtonMessageOK.Click, ButtonConnectionTypeInfoExit.Click, ButtonInternalPingInfoExit.Click, ButtonStreamerModeInfoExit.Click, ButtonLockExit.Click, ButtonUnlockExit.Click, ButtonExitApplicationExit.Click, ButtonSharingStatusOK.Click
+    Private Sub DialogExit_Click(sender As Object, e As RoutedEventArgs) Handles ButtonMessageOK.Click, ButtonConnectionTypeInfoExit.Click, ButtonInternalPingInfoExit.Click, ButtonStreamerModeInfoExit.Click, ButtonLockExit.Click, ButtonUnlockExit.Click, ButtonSharingStatusOK.Click
         CloseDialog()
+    End Sub
+
+    ''' <summary>
+    ''' A locked app that was not entered yet goes back to the passphrase, not into the app.
+    ''' </summary>
+    Private Sub ButtonExitApplicationExit_Click(sender As Object, e As RoutedEventArgs) Handles ButtonExitApplicationExit.Click
+        If AppUnlocked Then CloseDialog() Else ShowEnterApplication()
     End Sub
 
     Private Sub ButtonHelpConnectionType_Click(sender As Object, e As RoutedEventArgs) Handles ButtonHelpConnectionType.Click
