@@ -73,6 +73,22 @@ Public Class PingReductionEngineTests
     End Sub
 
     <Fact>
+    Public Sub AServiceStartCommandThatFailsIsReportedAsFailed()
+        Dim folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+        Directory.CreateDirectory(folder)
+        File.WriteAllText(Path.Combine(folder, "net"), "#!/bin/sh" & vbLf & "exit 2" & vbLf)
+        Process.Start("chmod", "+x " & Path.Combine(folder, "net")).WaitForExit()
+        Dim pathBefore As String = Environment.GetEnvironmentVariable("PATH")
+        Environment.SetEnvironmentVariable("PATH", folder & Path.PathSeparator & pathBefore)
+        Try
+            Assert.False(New PingReductionEngine().StartAppProcess())
+        Finally
+            Environment.SetEnvironmentVariable("PATH", pathBefore)
+            Directory.Delete(folder, True)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AClientThatIsNotRunningRaisesNotRunningException()
         Dim engine As New PingReductionEngine()
         Process.Start("vpnclient", "stop").WaitForExit()

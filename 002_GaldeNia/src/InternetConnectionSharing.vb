@@ -717,9 +717,9 @@ Public Class InternetConnectionSharing
     ''' <summary>
     ''' Verb only takes effect when UseShellExecute is True, so these commands run with this
     ''' process's own rights. sc, netsh and service changes need the application to be elevated
-    ''' already.
+    ''' already. It returns the started process.
     ''' </summary>
-    Friend Shared Sub ShellProcessStart(filename As String, Optional args As String = "", Optional waitForExit As Boolean = True)
+    Friend Shared Function ShellProcessStart(filename As String, Optional args As String = "", Optional waitForExit As Boolean = True) As Process
 
         Dim process As Process = New Process()
         process.StartInfo.FileName = filename
@@ -739,8 +739,9 @@ Public Class InternetConnectionSharing
                 Log("Process Error - SystemException")
             End Try
         End If
+        Return process
 
-    End Sub
+    End Function
 
     Friend Shared Sub Log(logMessage As String)
 

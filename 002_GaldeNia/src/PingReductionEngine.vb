@@ -200,14 +200,14 @@ Public Class PingReductionEngine
     End Sub
 
     ''' <summary>
-    ''' Starts the VPN Client service; False when the command could not be run.
+    ''' Starts the VPN Client service; False when the command could not be run or did not succeed.
     ''' </summary>
     Public Function StartAppProcess() As Boolean
         Return TryShellProcessStart("net", "start SEVPNCLIENT")
     End Function
 
     ''' <summary>
-    ''' Makes the VPN Client service start with Windows; False when the command could not be run.
+    ''' Makes the VPN Client service start with Windows; False when the command could not be run or did not succeed.
     ''' </summary>
     Public Function StartAppService() As Boolean
         Return TryShellProcessStart("SC", "config SEVPNCLIENT start=auto")
@@ -215,8 +215,8 @@ Public Class PingReductionEngine
 
     Private Function TryShellProcessStart(filename As String, args As String) As Boolean
         Try
-            ShellProcessStart(filename, args, True)
-            Return True
+            Dim process As Process = InternetConnectionSharing.ShellProcessStart(filename, args, True)
+            Return process.HasExited AndAlso process.ExitCode = 0
         Catch ex As ComponentModel.Win32Exception
             Log(filename & " " & args & " | " & ex.ToString)
             Return False
