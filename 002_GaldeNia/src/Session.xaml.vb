@@ -664,6 +664,10 @@ Partial Public Class ConnectingWindow
             TextBlockLockText.Text = TextBlockNameToText("TextBlockLockText") & ControlChars.CrLf & ControlChars.CrLf & "رمز عبور و تکرار آن باید یکسان و حداقل 4 حرف/عدد باشند"
             Return
         End If
+        Dim setting As AccountSetting = mainWindowObject.pingReductionEngine.configuredAccountSetting
+        setting.accountUsername = TextBoxConnectingUsename.Text
+        setting.accountPassword = PasswordBoxConnectingPassword.Password
+        setting.rememberUserPass = CheckBoxRememberMe.IsChecked
         Try
             File.WriteAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "app.lock"), "1")
             mainWindowObject.pingReductionEngine.SetPassphrase(passphrase)
