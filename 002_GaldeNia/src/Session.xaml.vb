@@ -514,6 +514,7 @@ Partial Public Class ConnectingWindow
         If mainWindowObject.AppLocked Then HideLockedOptions()
         ToggleButtonRegionChange.IsChecked = setting.changeSystemRegion
         ToggleButtonStreamMode.IsChecked = setting.streamMode
+        ToggleButtonTurboMode.IsChecked = Not Regex.IsMatch(File.ReadAllText(GetAppPath(setting.settingName, ".cfg")), "bool\sNoUdpAcceleration\strue", RegexOptions.IgnoreCase)
         ComboBoxNetworkType.SelectedIndex = 0
         serverMessages = mainWindowObject.pingReductionEngine.appMessageList.Where(Function(message) message.type.ToLower = "InAppBefore".ToLower).ToList()
         serverMessageIndex = 0
