@@ -19,6 +19,7 @@ Class SettingWindow
             ' Setting IsChecked raises the Checked handler only if the value changes, so the
             ' enabled states flip only on a real change.
             CheckBoxUseProxy.IsChecked = True
+            ComboBoxProxyType.SelectedIndex = mainWindowObject.pingReductionEngine.configuredProxySetting.type - 1
             TextBoxProxyAddress.Text = mainWindowObject.pingReductionEngine.configuredProxySetting.serverAddress
             TextBoxProxyPort.Text = mainWindowObject.pingReductionEngine.configuredProxySetting.serverPort
             If mainWindowObject.pingReductionEngine.configuredProxySetting.hasUserPass Then
