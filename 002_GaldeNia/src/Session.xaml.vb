@@ -807,6 +807,7 @@ Partial Public Class ConnectingWindow
             Dim internetNicName As String = mainWindowObject.pingReductionEngine.configuredAccountSetting.InternetNicName
             RunConsoleStep(Sub()
                                internetConnectionSharing.UnShare(internetNicName)
+                               internetConnectionSharing.EnableGaldeNia()
                                Dispatcher.Invoke(Sub() CloseDialog())
                            End Sub)
         End If
