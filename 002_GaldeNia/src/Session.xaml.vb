@@ -665,10 +665,7 @@ Partial Public Class ConnectingWindow
             TextBlockLockText.Text = TextBlockNameToText("TextBlockLockText") & ControlChars.CrLf & ControlChars.CrLf & "رمز عبور و تکرار آن باید یکسان و حداقل 4 حرف/عدد باشند"
             Return
         End If
-        Dim setting As AccountSetting = mainWindowObject.pingReductionEngine.configuredAccountSetting
-        setting.accountUsername = TextBoxConnectingUsename.Text
-        setting.accountPassword = PasswordBoxConnectingPassword.Password
-        setting.rememberUserPass = CheckBoxRememberMe.IsChecked
+        KeepAccountFields()
         Try
             File.WriteAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "app.lock"), "1")
             mainWindowObject.pingReductionEngine.SetPassphrase(passphrase)
@@ -712,15 +709,22 @@ Partial Public Class ConnectingWindow
             ShowMessage(GlobalVariablesFa.errorDic(14))
             Return
         End If
-        Dim setting As AccountSetting = mainWindowObject.pingReductionEngine.configuredAccountSetting
-        setting.accountUsername = TextBoxConnectingUsename.Text
-        setting.accountPassword = PasswordBoxConnectingPassword.Password
-        setting.rememberUserPass = CheckBoxRememberMe.IsChecked
+        KeepAccountFields()
         connectCancelled = False
         CloseDialog()
         ShowDialogGrid(GridConnectionStatus)
         Dim t As New Thread(AddressOf ConnectProcedure)
         t.Start()
+    End Sub
+
+    ''' <summary>
+    ''' Copies the user, password and remember flag from the fields into the account setting.
+    ''' </summary>
+    Private Sub KeepAccountFields()
+        Dim setting As AccountSetting = mainWindowObject.pingReductionEngine.configuredAccountSetting
+        setting.accountUsername = TextBoxConnectingUsename.Text
+        setting.accountPassword = PasswordBoxConnectingPassword.Password
+        setting.rememberUserPass = CheckBoxRememberMe.IsChecked
     End Sub
 
     Private Sub ButtonConnectionStatusCancel_Click(sender As Object, e As RoutedEventArgs) Handles ButtonConnectionStatusCancel.Click
