@@ -1,5 +1,9 @@
 Imports System.Threading
 
+' AServiceStartCommandThatFailsIsReportedAsFailed changes PATH, and Mono may crash when the
+' environment changes while another test starts a process.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' Runs against the SoftEther VPN Server and Client that tests/run starts on this machine, with
 ''' the hub, user and virtual NIC the shipped account file names.
