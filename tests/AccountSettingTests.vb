@@ -3,8 +3,8 @@ Imports System.Net
 Public Class AccountSettingTests
     Private Shared Function Saved(rememberUserPass As Boolean, routingMode As Integer) As AccountSetting
         Dim setting As New AccountSetting("account", "standard", "")
-        setting.accountUsername = "user"
-        setting.accountPassword = "pass"
+        setting.accountUsername = "us,er"
+        setting.accountPassword = "pa,ss"
         setting.rememberUserPass = rememberUserPass
         setting.routeId = 3
         setting.routingMode = routingMode
@@ -19,8 +19,8 @@ Public Class AccountSettingTests
     Public Sub SettingsOpenUnderTheirPassphraseWithThePasswordOnlyWhenRemembered()
         Dim opened As New AccountSetting("account", "standard", "")
         opened.OpenFromFile(Saved(True, 1).SaveToFile("passphrase"), "passphrase")
-        Assert.Equal("user", opened.accountUsername)
-        Assert.Equal("pass", opened.accountPassword)
+        Assert.Equal("us,er", opened.accountUsername)
+        Assert.Equal("pa,ss", opened.accountPassword)
         Assert.True(opened.rememberUserPass)
         Assert.Equal(3, opened.routeId)
         Assert.Equal(1, opened.routingMode)
@@ -29,7 +29,7 @@ Public Class AccountSettingTests
         Assert.False(opened.changeSystemRegion)
 
         opened.OpenFromFile(Saved(False, 0).SaveToFile("passphrase"), "passphrase")
-        Assert.Equal("user", opened.accountUsername)
+        Assert.Equal("us,er", opened.accountUsername)
         Assert.Equal("", opened.accountPassword)
         Assert.False(opened.streamMode)
     End Sub

@@ -213,13 +213,13 @@ Public Class AccountSetting
     Function SaveToFile(ByVal passphrase As String) As String
         Dim accountPasswordAppended As String
         If rememberUserPass = True Then
-            ' Field order must stay in step with the indexes read in OpenFromFile, and no joined
-            ' value may contain a comma, because loading splits on commas by position.
-            accountPasswordAppended = (accountUsername & "," & accountPassword & "," & rememberUserPass & "," & routeId & "," & routingMode & "," & routingGateWayNicMode1Id & "," & routingGateWayNicMode2GaldeNiaId & "," & routingGateWayNicMode2StreamId & "," & changeSystemRegion & "," & turboMode)
+            ' Field order must stay in step with the indexes read in OpenFromFile, which splits on
+            ' commas by position; username and password are percent-encoded, so they hold none.
+            accountPasswordAppended = (Uri.EscapeDataString(accountUsername) & "," & Uri.EscapeDataString(accountPassword) & "," & rememberUserPass & "," & routeId & "," & routingMode & "," & routingGateWayNicMode1Id & "," & routingGateWayNicMode2GaldeNiaId & "," & routingGateWayNicMode2StreamId & "," & changeSystemRegion & "," & turboMode)
 
         Else
             ' The password slot is kept but left empty so later fields keep their positions.
-            accountPasswordAppended = ((accountUsername & "," & "" & "," & rememberUserPass & "," & routeId & "," & routingMode & "," & routingGateWayNicMode1Id & "," & routingGateWayNicMode2GaldeNiaId & "," & routingGateWayNicMode2StreamId & "," & changeSystemRegion & "," & turboMode))
+            accountPasswordAppended = ((Uri.EscapeDataString(accountUsername) & "," & "" & "," & rememberUserPass & "," & routeId & "," & routingMode & "," & routingGateWayNicMode1Id & "," & routingGateWayNicMode2GaldeNiaId & "," & routingGateWayNicMode2StreamId & "," & changeSystemRegion & "," & turboMode))
         End If
         ' This string and the hashing below must match OpenFromFile exactly, or saved data can no
         ' longer be unprotected.
@@ -252,8 +252,8 @@ Public Class AccountSetting
             End Try
             Dim dataArray As String() = data.Split(",")
 
-            accountUsername = dataArray(0)
-            accountPassword = dataArray(1)
+            accountUsername = Uri.UnescapeDataString(dataArray(0))
+            accountPassword = Uri.UnescapeDataString(dataArray(1))
             ' Relies on implicit string conversion, so the text must be "True" or "False".
             rememberUserPass = dataArray(2)
             Dim out As Integer = 0
