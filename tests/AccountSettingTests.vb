@@ -12,6 +12,7 @@ Public Class AccountSettingTests
         setting.routingGateWayNicMode2GaldeNiaId = "{nic-2}"
         setting.routingGateWayNicMode2StreamId = "{nic-3}"
         setting.changeSystemRegion = False
+        setting.turboMode = False
         Return setting
     End Function
 
@@ -27,6 +28,7 @@ Public Class AccountSettingTests
         Assert.True(opened.streamMode)
         Assert.Equal({"{nic-1}", "{nic-2}", "{nic-3}"}, {opened.routingGateWayNicMode1Id, opened.routingGateWayNicMode2GaldeNiaId, opened.routingGateWayNicMode2StreamId})
         Assert.False(opened.changeSystemRegion)
+        Assert.False(opened.turboMode)
 
         opened.OpenFromFile(Saved(False, 0).SaveToFile("passphrase"), "passphrase")
         Assert.Equal("us,er", opened.accountUsername)

@@ -264,10 +264,13 @@ Public Class AccountSetting
             routingGateWayNicMode1Id = dataArray(5)
             routingGateWayNicMode2GaldeNiaId = dataArray(6)
             routingGateWayNicMode2StreamId = dataArray(7)
-            ' Shorter strings of eight fields still load; changeSystemRegion then keeps its
-            ' constructor default of True.
+            ' Shorter strings of eight or nine fields still load; changeSystemRegion and turboMode
+            ' then keep their constructor default of True.
             If dataArray.Count > 8 Then
                 changeSystemRegion = dataArray(8)
+            End If
+            If dataArray.Count > 9 Then
+                turboMode = dataArray(9)
             End If
             ' Any routing mode other than 0 turns stream mode on.
             If routingMode = 0 Then
