@@ -165,8 +165,8 @@ Public Class ConnnectionStatusWindow
                 mainWindowObject.pingReductionEngine.DisconnectAppAccount(mainWindowObject.pingReductionEngine.configuredAccountSetting.settingName, False, True)
                 mainWindowObject.pingReductionEngine.ExitAppProcess(True)
                 ' Each route is removed with the same host mask it was added with, so no
-                ' split-tunnel route outlives the session.
-                For Each route As String In ListBoxSplitTunnelNetworks.Items
+                ' split-tunnel route outlives the session. The list is read on the UI thread.
+                For Each route As String In Dispatcher.Invoke(Function() ListBoxSplitTunnelNetworks.Items.Cast(Of String).ToList())
                     mainWindowObject.pingReductionEngine.ShellProcessStart("route", "DELETE " & route & " MASK 255.255.255.255", True)
                 Next
                 Dispatcher.Invoke(Sub()
