@@ -275,7 +275,7 @@ Public Class ConnnectionStatusWindow
         message &= "... منتظر باشید" & vbCrLf
         message = message & currentAccountSetting.sessionStatusInfo.tcpConnectionsNumbers & " / " & currentAccountSetting.maxNumberOfTcpConnections
         mainWindowObject.transitionerSlideSessionStatus.TextBlockConnectionNumber.Text = ":(کانکشن های موازی به فقط و فقط یک سرور (حداکثر " & currentAccountSetting.maxNumberOfTcpConnections & " تا"
-        TextBlockInAppAfterMessage.Text = message
+        TextBlockParallelConnectionStatus.Text = message
         GridParallelConnectionStatus.Visibility = Visibility.Visible
         GridInAppAfterMessage.Visibility = Visibility.Collapsed
         DialogHostMessageInAppAfter.IsOpen = True
