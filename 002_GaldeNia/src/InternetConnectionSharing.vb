@@ -143,10 +143,8 @@ Public Class InternetConnectionSharing
                             intPart = CInt(nameVPNClient.Groups(2).Value)
                         End If
 
-                        ' Two adapters that parse to the same number make Add throw
-                        ' ArgumentException, which the NullReferenceException handler below does
-                        ' not catch.
-                        Me.galdeNiaNetworkDriverList.Add(intPart, networkAdaptor)
+                        ' Of two adapters that parse to the same number, the later one keeps it.
+                        Me.galdeNiaNetworkDriverList(intPart) = networkAdaptor
                     ElseIf descriptionVPNClient.Success Then
                         If (descriptionVPNClient.Groups(2).Value = descriptionVPNClient.Groups(3).Value) Then
                             intPart = 0
@@ -156,7 +154,7 @@ Public Class InternetConnectionSharing
                             intPart = CInt(descriptionVPNClient.Groups(2).Value)
                         End If
 
-                        Me.galdeNiaNetworkDriverList.Add(intPart, networkAdaptor)
+                        Me.galdeNiaNetworkDriverList(intPart) = networkAdaptor
                     End If
 
                 Catch ex As NullReferenceException
@@ -237,7 +235,7 @@ Public Class InternetConnectionSharing
                             intPart = CInt(nameVPNClient.Groups(2).Value)
                         End If
 
-                        Me.galdeNiaNetworkDriverList.Add(intPart, networkAdaptor)
+                        Me.galdeNiaNetworkDriverList(intPart) = networkAdaptor
 
                     ElseIf descriptionVPNClient.Success Then
 
@@ -249,7 +247,7 @@ Public Class InternetConnectionSharing
                             intPart = CInt(descriptionVPNClient.Groups(2).Value)
                         End If
 
-                        Me.galdeNiaNetworkDriverList.Add(intPart, networkAdaptor)
+                        Me.galdeNiaNetworkDriverList(intPart) = networkAdaptor
 
                     End If
 
@@ -324,7 +322,7 @@ Public Class InternetConnectionSharing
                             intPart = CInt(nameVPNClient.Groups(2).Value)
                         End If
 
-                        Me.galdeNiaNetworkDriverList.Add(intPart, networkAdaptor)
+                        Me.galdeNiaNetworkDriverList(intPart) = networkAdaptor
                     ElseIf descriptionVPNClient.Success Then
 
                         If (descriptionVPNClient.Groups(2).Value = descriptionVPNClient.Groups(3).Value) Then
@@ -335,7 +333,7 @@ Public Class InternetConnectionSharing
                             intPart = CInt(descriptionVPNClient.Groups(2).Value)
                         End If
 
-                        Me.galdeNiaNetworkDriverList.Add(intPart, networkAdaptor)
+                        Me.galdeNiaNetworkDriverList(intPart) = networkAdaptor
                     End If
 
                 End If
