@@ -276,8 +276,8 @@ Public Class InternetConnectionSharing
 
         ' Only adapters whose id appears in both the before and after snapshots are carried into
         ' the final list.
-        For i As Integer = 0 To Math.Min(Me.NICCollectionBefore.Count, Me.NICCollectionAfter.Count) - 1
-            For j As Integer = 0 To Math.Min(Me.NICCollectionBefore.Count, Me.NICCollectionAfter.Count) - 1
+        For i As Integer = 0 To Me.NICCollectionBefore.Count - 1
+            For j As Integer = 0 To Me.NICCollectionAfter.Count - 1
 
                 If (Me.NICCollectionBefore(i).id = Me.NICCollectionAfter(j).id) Then
                     Dim changed As Boolean
