@@ -38,7 +38,8 @@ Class Application
             ' Set application-specific GPU preference
             regPath = "SOFTWARE\Microsoft\DirectX\UserGpuPreferences"
             Using key As RegistryKey = Registry.CurrentUser.CreateSubKey(regPath)
-                Dim preference As String = $"GpuPreference={If(Environment.Is64BitProcess, 1, 0)};"
+                ' 0 lets Windows decide, 1 is power saving, 2 high performance.
+                Dim preference As String = "GpuPreference=2;"
                 ' Keyed by the full executable path, so a moved executable has no entry.
                 key.SetValue(appPath, preference, RegistryValueKind.String)
             End Using
