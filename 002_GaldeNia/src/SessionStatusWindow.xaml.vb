@@ -32,8 +32,9 @@ Public Class SessionStatusWindow
             PackIconTurboMode.Kind = CType(1891, MaterialDesignThemes.Wpf.PackIconKind)
         End If
         TextBoxConnectionNumber.Text = configuredAccountSetting.sessionStatusInfo.tcpConnectionsNumbers
-        ' "hh" is only the hours part, so days are dropped: 25 hours shows as 01:00:00.
-        TextBoxUpTime.Text = (DateTime.UtcNow - configuredAccountSetting.sessionStatusInfo.sessionStartTimeAsDate).ToString("hh\:mm\:ss")
+        ' Whole hours, days included: 25 hours shows as 25:00:00.
+        Dim upTime As TimeSpan = DateTime.UtcNow - configuredAccountSetting.sessionStatusInfo.sessionStartTimeAsDate
+        TextBoxUpTime.Text = Math.Floor(upTime.TotalHours).ToString("00") & upTime.ToString("\:mm\:ss")
         ' Divided by 1,000,000 and truncated, not rounded, to two decimals, e.g. 1,239,999 gives
         ' 1.23. The total adds the already truncated parts.
         Dim upTraffic = Math.Floor((configuredAccountSetting.sessionStatusInfo.uploadTrafficDouble / 1000000) * 100) / 100
