@@ -341,6 +341,7 @@ Public Class AccountSetting
         Dim myStreamReader As System.IO.StreamReader
         myStreamReader = myProcess.StandardOutput()
         Dim myString As String = myStreamReader.ReadToEnd()
+        myProcess.Dispose()
         ' Group 1 is the gateway, group 2 the interface address, group 3 the metric; rows whose
         ' gateway is not a dotted address, such as On-link, do not match.
         Dim pattern_internet_ip As String = "[\s]*0.0.0.0[\s]*0.0.0.0[\s]*(\d{1,3}\.\d{1,3}\.\d{1,3}\.\d{1,3}(?:\/\d{2})?)[\s]*(\d{1,3}\.\d{1,3}\.\d{1,3}\.\d{1,3}(?:\/\d{2})?)[\s]*([\d]+)"
