@@ -678,6 +678,7 @@ Public Class InternetConnectionSharing
             }
             }
         process.Start()
+        process.Dispose()
 
     End Sub
     Private Function GetInterfaceIndex(interfaceDescription As String) As Integer
@@ -697,6 +698,7 @@ Public Class InternetConnectionSharing
         process.Start()
 
         Dim stdout As String = process.StandardOutput.ReadToEnd()
+        process.Dispose()
         ' Each interface line of "route print" looks like "  12...00 ff 4a 1b 2c 3d ......VPN
         ' Client Adapter - VPN". Group 1 takes the index (12), and .{17} spans the six-byte MAC
         ' written as "xx xx xx xx xx xx" (6*2 + 5 spaces = 17). The trailing "." eats the carriage

@@ -106,6 +106,7 @@ Public Class PingReductionEngine
         process.StandardInput.Close()
         Dim output As String = process.StandardOutput.ReadToEnd()
         process.WaitForExit()
+        process.Dispose()
         If output.Contains("(Error code: 1)") Then
             Throw New NotRunningException(output)
         End If
