@@ -31,14 +31,14 @@ Public Class InternetConnectionSharing
         End If
         ' Each service is set to start automatically and then started before any sharing call. net
         ' start on a service that is already running only prints an error, which is ignored.
-        Me.ShellProcessStart("SC", "config DcomLaunch start=auto", True)
-        Me.ShellProcessStart("net", "start DcomLaunch", True)
-        Me.ShellProcessStart("SC", "config RpcEptMapper start=auto", True)
-        Me.ShellProcessStart("net", "start RpcEptMapper", True)
-        Me.ShellProcessStart("SC", "config SharedAccess start=auto", True)
-        Me.ShellProcessStart("net", "start SharedAccess", True)
-        Me.ShellProcessStart("SC", "config PlugPlay start=auto", True)
-        Me.ShellProcessStart("net", "start PlugPlay", True)
+        ShellProcessStart("SC", "config DcomLaunch start=auto", True)
+        ShellProcessStart("net", "start DcomLaunch", True)
+        ShellProcessStart("SC", "config RpcEptMapper start=auto", True)
+        ShellProcessStart("net", "start RpcEptMapper", True)
+        ShellProcessStart("SC", "config SharedAccess start=auto", True)
+        ShellProcessStart("net", "start SharedAccess", True)
+        ShellProcessStart("SC", "config PlugPlay start=auto", True)
+        ShellProcessStart("net", "start PlugPlay", True)
 
         If Me.OSVersion = 2 Then
             Me.AddRegistry()
@@ -58,9 +58,9 @@ Public Class InternetConnectionSharing
 
             Try
 
-                Dim currentUserKey As RegistryKey = Microsoft.Win32.RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, Microsoft.Win32.RegistryView.Registry64)
-                Dim RegistryKey = currentUserKey.OpenSubKey(ParentKey, True)
-                RegistryKey.SetValue("EnableRebootPersistConnection", 1, RegistryValueKind.DWord)
+                Dim localMachineKey As RegistryKey = Microsoft.Win32.RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, Microsoft.Win32.RegistryView.Registry64)
+                Dim sharedAccessKey = localMachineKey.OpenSubKey(ParentKey, True)
+                sharedAccessKey.SetValue("EnableRebootPersistConnection", 1, RegistryValueKind.DWord)
             Catch ex As Exception
 
             End Try
@@ -69,9 +69,9 @@ Public Class InternetConnectionSharing
 
             Try
 
-                Dim currentUserKey As RegistryKey = Microsoft.Win32.RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, Microsoft.Win32.RegistryView.Registry32)
-                Dim RegistryKey = currentUserKey.OpenSubKey(ParentKey, True)
-                RegistryKey.SetValue("EnableRebootPersistConnection", 1, RegistryValueKind.DWord)
+                Dim localMachineKey As RegistryKey = Microsoft.Win32.RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, Microsoft.Win32.RegistryView.Registry32)
+                Dim sharedAccessKey = localMachineKey.OpenSubKey(ParentKey, True)
+                sharedAccessKey.SetValue("EnableRebootPersistConnection", 1, RegistryValueKind.DWord)
             Catch ex As Exception
 
             End Try
@@ -98,18 +98,18 @@ Public Class InternetConnectionSharing
             Dim Searcher As ManagementObjectSearcher = New ManagementObjectSearcher(Scope, Query)
             Dim Coll As ManagementObjectCollection = Searcher.[Get]()
 
-            For Each NetworkArdapter As ManagementBaseObject In Coll
+            For Each adapter As ManagementBaseObject In Coll
 
                 Try
 
                     Dim networkAdaptor As NetworkAdaptor = New NetworkAdaptor With {
-                            .name = If((NetworkArdapter("Name") Is Nothing), "", NetworkArdapter("Name")),
-                            .description = If((NetworkArdapter("InterfaceDescription") Is Nothing), "", NetworkArdapter("InterfaceDescription")),
-                            .id = NetworkArdapter("DeviceID"),
-                            .operationalStatus = NetworkArdapter("InterfaceOperationalStatus"),
-                            .type = NetworkArdapter("InterfaceType"),
+                            .name = If((adapter("Name") Is Nothing), "", adapter("Name")),
+                            .description = If((adapter("InterfaceDescription") Is Nothing), "", adapter("InterfaceDescription")),
+                            .id = adapter("DeviceID"),
+                            .operationalStatus = adapter("InterfaceOperationalStatus"),
+                            .type = adapter("InterfaceType"),
                             .statusChanged = False,
-                            .driverManagement = NetworkArdapter
+                            .driverManagement = adapter
                             }
 
                     ' Adapters without an id are left out of the list, but they can still be
@@ -158,7 +158,7 @@ Public Class InternetConnectionSharing
                     End If
 
                 Catch ex As NullReferenceException
-                    Me.Log("GetNics Error occured == >> " & ex.ToString())
+                    Log("GetNics Error occured == >> " & ex.ToString())
                 End Try
 
             Next
@@ -168,14 +168,14 @@ Public Class InternetConnectionSharing
             Dim Query As SelectQuery = New SelectQuery("SELECT * FROM Win32_NetworkAdapter")
             Dim Searcher As ManagementObjectSearcher = New ManagementObjectSearcher(Query)
 
-            For Each NetworkArdapter As ManagementObject In Searcher.[Get]()
+            For Each adapter As ManagementObject In Searcher.[Get]()
 
                 Try
                     Dim operationalStatus As Integer
                     ' The Win32_NetworkAdapter status and type values are mapped onto the codes
                     ' the MSFT_NetAdapter branch returns directly, so later filters and
                     ' comparisons work the same on either OS branch.
-                    Dim nicStatus As Integer = CInt(NetworkArdapter("StatusInfo"))
+                    Dim nicStatus As Integer = CInt(adapter("StatusInfo"))
                     If (nicStatus = 3) Then
                         'enabled
                         operationalStatus = 1
@@ -187,7 +187,7 @@ Public Class InternetConnectionSharing
                     End If
 
                     Dim adapterType As Integer
-                    Dim nicAdapterType As Integer = CInt(NetworkArdapter("AdapterTypeID"))
+                    Dim nicAdapterType As Integer = CInt(adapter("AdapterTypeID"))
 
                     If (nicAdapterType = 0) Then
                         'ethernet
@@ -203,13 +203,13 @@ Public Class InternetConnectionSharing
                     End If
 
                     Dim networkAdaptor As NetworkAdaptor = New NetworkAdaptor With {
-                            .name = If((NetworkArdapter("Name") Is Nothing), "", NetworkArdapter("Name")),
-                            .description = If((NetworkArdapter("Description") Is Nothing), "", NetworkArdapter("Description")),
-                            .id = NetworkArdapter("GUID"),
+                            .name = If((adapter("Name") Is Nothing), "", adapter("Name")),
+                            .description = If((adapter("Description") Is Nothing), "", adapter("Description")),
+                            .id = adapter("GUID"),
                             .operationalStatus = operationalStatus,
                             .type = adapterType,
                             .statusChanged = False,
-                            .driverManagement = NetworkArdapter
+                            .driverManagement = adapter
                             }
 
                     If Not networkAdaptor.id = "" Then
@@ -252,7 +252,7 @@ Public Class InternetConnectionSharing
                     End If
 
                 Catch ex As NullReferenceException
-                    Me.Log("GetNics Error occured == >> " & ex.ToString())
+                    Log("GetNics Error occured == >> " & ex.ToString())
                 End Try
 
             Next
@@ -368,11 +368,7 @@ Public Class InternetConnectionSharing
 
             If currentlySharedConnections.Exists Then
 
-                Dim homeConnection As NETCONLib.INetConnection = currentlySharedConnections.HomeConnection
                 Dim sharedConnection As NETCONLib.INetConnection = currentlySharedConnections.SharedConnection
-
-                Dim homeGuid As String = IcsManager.GetProperties(homeConnection).Guid
-
 
                 Dim sharedGuid As String = IcsManager.GetProperties(sharedConnection).Guid
 
@@ -446,13 +442,8 @@ Public Class InternetConnectionSharing
         Dim nicList As List(Of NetworkAdaptor) = Me.GetNics()
         For Each networkAdaptor In nicList
             If networkAdaptor.id = deviceID Then
-                If Me.OSVersion = 2 Then
-                    Dim args As String() = New String() {""}
-                    networkAdaptor.driverManagement.InvokeMethod("Enable", args)
-                Else
-                    Dim args As String() = New String() {""}
-                    networkAdaptor.driverManagement.InvokeMethod("Enable", args)
-                End If
+                Dim args As String() = New String() {""}
+                networkAdaptor.driverManagement.InvokeMethod("Enable", args)
 
                 Exit For
             End If
@@ -464,15 +455,8 @@ Public Class InternetConnectionSharing
         Dim nicList As List(Of NetworkAdaptor) = Me.GetNics()
         For Each networkAdaptor In nicList
             If networkAdaptor.id = deviceID Then
-                If Me.OSVersion = 2 Then
-
-                    Dim args As String() = New String() {""}
-                    networkAdaptor.driverManagement.InvokeMethod("Disable", args)
-                Else
-
-                    Dim args As String() = New String() {""}
-                    Dim result As Integer = CInt(networkAdaptor.driverManagement.InvokeMethod("Disable", args))
-                End If
+                Dim args As String() = New String() {""}
+                networkAdaptor.driverManagement.InvokeMethod("Disable", args)
 
                 Exit For
             End If
@@ -494,9 +478,7 @@ Public Class InternetConnectionSharing
         Dim currentlySharedConnections As NetShare = IcsManager.GetCurrentlySharedConnections()
         If currentlySharedConnections.Exists Then
             Dim homeConnection As NETCONLib.INetConnection = currentlySharedConnections.HomeConnection
-            Dim sharedConnection As NETCONLib.INetConnection = currentlySharedConnections.SharedConnection
             Dim homeGuid As String = IcsManager.GetProperties(homeConnection).Guid
-            Dim sharedGuid As String = IcsManager.GetProperties(sharedConnection).Guid
 
 
             Dim allNetworkInterfaces As NetworkInterface() = NetworkInterface.GetAllNetworkInterfaces()
@@ -551,7 +533,7 @@ Public Class InternetConnectionSharing
                     Dim privateDeviceInterfaceIndex As Integer = Me.GetInterfaceIndex(privateNetwork.Description)
                     ' A larger metric makes Windows prefer routes through other interfaces over
                     ' the private adapter.
-                    Me.ShellProcessStart("netsh", "interface ipv4 set interface " & privateDeviceInterfaceIndex & " metric=200", True)
+                    ShellProcessStart("netsh", "interface ipv4 set interface " & privateDeviceInterfaceIndex & " metric=200", True)
                 End If
 
             Else
@@ -567,25 +549,24 @@ Public Class InternetConnectionSharing
     ''' </summary>
     Private Sub SetIPViaNetsh(deviceID As String, ip_address As String, subnet_mask As String, default_gateway As String)
 
-        Dim networkDriverName As String = ""
+        Dim networkDriverDescription As String = ""
 
         For Each nic In Me.GetNics(True, False)
             If nic.id = deviceID Then
-                networkDriverName = nic.name
-                networkDriverName = nic.description
+                networkDriverDescription = nic.description
             End If
         Next
 
         ' The interface is located in "route print" output by description, so the index is -1 if
         ' the description is not listed there.
-        Dim intfIndex As Integer = Me.GetInterfaceIndex(networkDriverName)
+        Dim intfIndex As Integer = Me.GetInterfaceIndex(networkDriverDescription)
 
         Dim args As String = "interface ip set address " & intfIndex & " static " & ip_address & " " & subnet_mask
         If (default_gateway <> "") Then
             args &= " " & default_gateway
         End If
 
-        Me.ShellProcessStart("netsh", args, True)
+        ShellProcessStart("netsh", args, True)
 
     End Sub
     Public Function Share(privateDeviceId As String, consoleNicName As String) As Boolean
@@ -615,7 +596,7 @@ Public Class InternetConnectionSharing
             IcsManager.ShareConnection(galdeNia, privateDevice)
             If (consoleNicName <> "") Then
                 ' The alias is quoted so names with spaces reach PowerShell as one argument.
-                Me.ShellProcessStart("PowerShell.exe", String.Format("Set-NetConnectionProfile -InterfaceAlias ""{0}"" -NetworkCategory Private", consoleNicName), True)
+                ShellProcessStart("PowerShell.exe", String.Format("Set-NetConnectionProfile -InterfaceAlias ""{0}"" -NetworkCategory Private", consoleNicName), True)
             End If
             ' EnableDHCP starts netsh without waiting, so Share can return True before the address
             ' change has finished.
@@ -630,22 +611,11 @@ Public Class InternetConnectionSharing
     End Function
     Public Function UnShare(internetNicName As String) As Boolean
 
-        Dim currentlySharedConnections As NetShare = IcsManager.GetCurrentlySharedConnections()
-        If currentlySharedConnections.Exists Then
-            Dim homeConnection As NETCONLib.INetConnection = currentlySharedConnections.HomeConnection
-            Dim sharedConnection As NETCONLib.INetConnection = currentlySharedConnections.SharedConnection
-
-            IcsManager.ShareConnection(Nothing, Nothing)
-
-        Else
-
-            IcsManager.ShareConnection(Nothing, Nothing)
-
-        End If
+        IcsManager.ShareConnection(Nothing, Nothing)
 
         If (internetNicName <> "") Then
             ' The internet adapter is set back to the Public profile when sharing is turned off.
-            Me.ShellProcessStart("PowerShell.exe", String.Format("Set-NetConnectionProfile -InterfaceAlias ""{0}"" -NetworkCategory Public", internetNicName), True)
+            ShellProcessStart("PowerShell.exe", String.Format("Set-NetConnectionProfile -InterfaceAlias ""{0}"" -NetworkCategory Public", internetNicName), True)
         End If
         ' Disabling the VPN adapter happens after sharing is cleared, whether or not a pair
         ' existed.
@@ -656,16 +626,15 @@ Public Class InternetConnectionSharing
     End Function
     Public Sub EnableDHCP(deviceID As String)
 
-        Dim networkDriverName As String = ""
+        Dim networkDriverDescription As String = ""
 
         For Each nic In Me.GetNics(True, False)
             If nic.id = deviceID Then
-                networkDriverName = nic.name
-                networkDriverName = nic.description
+                networkDriverDescription = nic.description
             End If
         Next
 
-        Dim intfIndex As Integer = Me.GetInterfaceIndex(networkDriverName)
+        Dim intfIndex As Integer = Me.GetInterfaceIndex(networkDriverDescription)
         Dim args As String = "interface ip set address " & intfIndex & " dhcp"
 
         Dim process As Process = New Process With {
@@ -706,8 +675,7 @@ Public Class InternetConnectionSharing
         Dim pattern As String = "(\d+)\.+.{17}\s*\.*" & Regex.Escape(interfaceDescription) & ".$"
         Dim matches = Regex.Matches(stdout, pattern, RegexOptions.Multiline)
         If matches.Count > 0 Then
-            Dim intfIndex As Integer = CInt(matches(0).Groups(1).Value)
-            Return intfIndex
+            Return CInt(matches(0).Groups(1).Value)
         Else
             ' A description that appears in no interface line gives -1, and callers pass it to
             ' netsh unchecked.
