@@ -1,4 +1,4 @@
-Imports GaldeNia.IcsManager
+Imports IcsManagerLibrary
 Imports DnsClient
 Imports System.Net.NetworkInformation
 Imports System.Drawing
