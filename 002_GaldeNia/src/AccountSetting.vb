@@ -235,12 +235,11 @@ Public Class AccountSetting
     Sub OpenFromFile(ByVal inputLine As String, ByVal passphrase As String)
 
         Try
-            Dim protectedText As String = inputLine
             Dim data As String = ""
             Try
                 Dim app_entropy As String = ("2r~_hESC:{uE@7p,nd^,z}56,q74H;u(HvCE3;Bc-F!8JK;.c1mQ+gM8B#Lp9)gNV")
                 Dim final_entropy_bytes As Byte() = SHA256.Create().ComputeHash(Encoding.UTF8.GetBytes(passphrase & app_entropy))
-                Dim decryptedInBytes As Byte() = ProtectedData.Unprotect(Convert.FromBase64String(protectedText), final_entropy_bytes, DataProtectionScope.CurrentUser)
+                Dim decryptedInBytes As Byte() = ProtectedData.Unprotect(Convert.FromBase64String(inputLine), final_entropy_bytes, DataProtectionScope.CurrentUser)
                 data = Encoding.UTF8.GetString(decryptedInBytes)
             Catch ex As System.FormatException
                 ' Input that is not valid Base64 ends up here.
@@ -338,25 +337,23 @@ Public Class AccountSetting
             .RedirectStandardOutput = True
         End With
         myProcess.Start()
-        Dim myStreamReader As System.IO.StreamReader
-        myStreamReader = myProcess.StandardOutput()
-        Dim myString As String = myStreamReader.ReadToEnd()
+        Dim myString As String = myProcess.StandardOutput.ReadToEnd()
         myProcess.Dispose()
         ' Group 1 is the gateway, group 2 the interface address, group 3 the metric; rows whose
         ' gateway is not a dotted address, such as On-link, do not match.
         Dim pattern_internet_ip As String = "[\s]*0.0.0.0[\s]*0.0.0.0[\s]*(\d{1,3}\.\d{1,3}\.\d{1,3}\.\d{1,3}(?:\/\d{2})?)[\s]*(\d{1,3}\.\d{1,3}\.\d{1,3}\.\d{1,3}(?:\/\d{2})?)[\s]*([\d]+)"
         Dim lowest_metric As Integer = Integer.MaxValue
         Dim matchCollection As MatchCollection = Regex.Matches(myString, pattern_internet_ip)
-        Dim homepage_match As Match
+        Dim default_route_match As Match
         If matchCollection.Count > 0 Then
-            homepage_match = matchCollection.Item(0)
+            default_route_match = matchCollection.Item(0)
             For Each route_match As Match In matchCollection
                 If CInt(route_match.Groups.Item(3).Value) < lowest_metric Then
                     lowest_metric = CInt(route_match.Groups.Item(3).Value)
-                    homepage_match = route_match
+                    default_route_match = route_match
                 End If
             Next
-            Return homepage_match.Groups.Item(1).Value
+            Return default_route_match.Groups.Item(1).Value
         Else
             Return ""
         End If
@@ -374,16 +371,16 @@ Public Class AccountSetting
     ''' process has finished; errors from the wait are swallowed.
     ''' </summary>
     Private Sub ShellProcessStart(ByVal filename As String, Optional ByVal args As String = "", Optional ByVal waitForExit As Boolean = True)
-        Dim myProcess20 As New Process()
-        myProcess20.StartInfo.FileName = filename
-        myProcess20.StartInfo.Verb = "RunAs"
-        myProcess20.StartInfo.CreateNoWindow = True
-        myProcess20.StartInfo.Arguments = args
-        myProcess20.StartInfo.UseShellExecute = False
-        myProcess20.Start()
+        Dim myProcess As New Process()
+        myProcess.StartInfo.FileName = filename
+        myProcess.StartInfo.Verb = "RunAs"
+        myProcess.StartInfo.CreateNoWindow = True
+        myProcess.StartInfo.Arguments = args
+        myProcess.StartInfo.UseShellExecute = False
+        myProcess.Start()
         If waitForExit = True Then
             Try
-                myProcess20.WaitForExit(15000)
+                myProcess.WaitForExit(15000)
             Catch ex As Win32Exception
             Catch ex As SystemException
             End Try
@@ -405,13 +402,11 @@ Public Class AccountSetting
             .RedirectStandardOutput = True
         End With
         myProcess.Start
-        Dim myStreamReader As System.IO.StreamReader
-        myStreamReader = myProcess.StandardOutput()
-        Dim myString As String = myStreamReader.ReadToEnd()
+        Dim myString As String = myProcess.StandardOutput.ReadToEnd()
         ' The description is escaped so its characters match literally; it must end the line, with
         ' one trailing character allowed, after a fixed 17-character column.
-        Dim pattern_wifi_no As String = "(\d+)\.+.{17}\s*\.*" & Regex.Escape(interfaceDescription) & ".$"
-        Dim matchCollection As MatchCollection = Regex.Matches(myString, pattern_wifi_no, RegexOptions.Multiline)
+        Dim pattern_interface_index As String = "(\d+)\.+.{17}\s*\.*" & Regex.Escape(interfaceDescription) & ".$"
+        Dim matchCollection As MatchCollection = Regex.Matches(myString, pattern_interface_index, RegexOptions.Multiline)
         If matchCollection.Count > 0 Then
             ' The first matching line wins; its captured digits are converted to Integer on
             ' return.
