@@ -9,7 +9,7 @@ Public Class SessionStatusContainerTests
         Dim status As New SessionStatusContainer(connectedOutput)
         Assert.Equal("Connection Completed (Session Established)", status.status)
         Assert.Equal("localhost", status.serverName)
-        Assert.Equal("G1", status.conenctionGate)
+        Assert.Equal("G1", status.connectionGate)
         Assert.Equal(6, status.tcpConnectionsNumbersAsInteger)
         Assert.Equal(1638.0, status.uploadTrafficDouble)
         Assert.Equal(1122.0, status.downloadTrafficDouble)
@@ -18,7 +18,7 @@ Public Class SessionStatusContainerTests
 
     <Fact>
     Public Sub AnyPortButTcp443IsGateG2()
-        Assert.Equal("G2", New SessionStatusContainer(connectedOutput.Replace("TCP Port 443", "TCP Port 992")).conenctionGate)
+        Assert.Equal("G2", New SessionStatusContainer(connectedOutput.Replace("TCP Port 443", "TCP Port 992")).connectionGate)
     End Sub
 
     <Fact>

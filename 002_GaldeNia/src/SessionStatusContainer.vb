@@ -35,16 +35,16 @@ Public Class SessionStatusContainer
     ''' </summary>
     Private Property rePatternToPropertyDictionary As New Dictionary(Of String, System.Reflection.PropertyInfo)
 
-    Public Property conenctionGate As String
+    Public Property connectionGate As String
 
     Public Sub New(appOutput As String, Optional previousStatus As SessionStatusContainer = Nothing)
         ' Come from cmd/bash result
-        Dim accountNotConnectedOutputPatter As String = "Error code: 37"
+        Dim accountNotConnectedOutputPattern As String = "Error code: 37"
         Dim accountHasErrorOutputPattern As String = "Error occurred"
 
         ' The code 37 check runs first, so output that also contains "Error occurred" raises the
         ' not-connected exception.
-        If Regex.Match(appOutput, accountNotConnectedOutputPatter).Success Then
+        If Regex.Match(appOutput, accountNotConnectedOutputPattern).Success Then
             Throw New AccountStatusNotConnectedException(appOutput)
         ElseIf Regex.Match(appOutput, accountHasErrorOutputPattern).Success Then
             Throw New AccountStatusException(appOutput)
@@ -85,9 +85,9 @@ Public Class SessionStatusContainer
 
         ' Any other port text, including an empty one, falls to G2.
         If Regex.Match(port, "TCP Port 443").Success Then
-            conenctionGate = "G1"
+            connectionGate = "G1"
         Else
-            conenctionGate = "G2"
+            connectionGate = "G2"
         End If
 
         Try

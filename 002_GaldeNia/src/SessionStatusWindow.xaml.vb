@@ -23,7 +23,7 @@ Public Class SessionStatusWindow
         ElseIf Regex.Match(configuredAccountSetting.sessionStatusInfo.status.ToLower, "Connection to VPN Server Started".ToLower).Success Then
             TextBoxConnectionStatusDetails.Text = ".فرآیند اتصال آغاز شد"
         End If
-        TextBoxConnectionGate.Text = configuredAccountSetting.sessionStatusInfo.conenctionGate
+        TextBoxConnectionGate.Text = configuredAccountSetting.sessionStatusInfo.connectionGate
 
         ' Any value other than "yes", in any case, selects the second icon.
         If configuredAccountSetting.sessionStatusInfo.udpAccelerationActive.ToLower = "yes" Then
@@ -40,8 +40,7 @@ Public Class SessionStatusWindow
         Dim upTraffic = Math.Floor((configuredAccountSetting.sessionStatusInfo.uploadTrafficDouble / 1000000) * 100) / 100
         Dim downTraffic = Math.Floor((configuredAccountSetting.sessionStatusInfo.downloadTrafficDouble / 1000000) * 100) / 100
         Dim allUsageTraffic = upTraffic + downTraffic
-        Dim usageDescriptionText As String = allUsageTraffic & " MB" & vbCrLf & "(D: " & downTraffic & "  +  U: " & upTraffic & ")"
-        TextBoxSessionTraffic.Text = usageDescriptionText
+        TextBoxSessionTraffic.Text = allUsageTraffic & " MB" & vbCrLf & "(D: " & downTraffic & "  +  U: " & upTraffic & ")"
         ' With nothing selected, "-" is shown instead of the combo's text.
         If mainWindowObject.transitionerSlideConnectingWindow.ComboBoxNetworkType.SelectedItem Is Nothing Then
             TextBoxConnectionType.Text = "-"
