@@ -49,10 +49,10 @@ Partial Public Class ConnectingWindow
         ' In VB, a Nothing string equals "", so OrElse stops before .Length is read on Nothing.
         ' Any passphrase of 4 or more characters goes on to the real check.
         If (passphrase = "" OrElse passphrase.Length < 4) Then
-            Dim MatchFound As String = TextBlockNameToText("TextBlockEnterApplication")
-            MatchFound += ControlChars.CrLf + ControlChars.CrLf + "لطفا رمز عبور را به درستی وارد کنید"
-            MatchFound += ControlChars.CrLf + "(حداقل 4 حرف/عدد)"
-            TextBlockEnterApplication.Text = MatchFound
+            Dim message As String = TextBlockNameToText("TextBlockEnterApplication")
+            message += ControlChars.CrLf + ControlChars.CrLf + "لطفا رمز عبور را به درستی وارد کنید"
+            message += ControlChars.CrLf + "(حداقل 4 حرف/عدد)"
+            TextBlockEnterApplication.Text = message
             Return
         End If
         'try to unlock requested passhrase to see if content is json 
@@ -112,10 +112,10 @@ Partial Public Class ConnectingWindow
             appLockPassphrase = passphrase
         Catch wrongPass As WrongAppPassphrase
             'wrong passphrase for app data json file
-            Dim MatchFound As String = TextBlockNameToText("TextBlockEnterApplication")
-            MatchFound += ControlChars.CrLf + ControlChars.CrLf + "رمز عبور نادرست وارد شده است"
-            MatchFound += ControlChars.CrLf + "لطفا مجدد تلاش کنید"
-            TextBlockEnterApplication.Text = MatchFound
+            Dim message As String = TextBlockNameToText("TextBlockEnterApplication")
+            message += ControlChars.CrLf + ControlChars.CrLf + "رمز عبور نادرست وارد شده است"
+            message += ControlChars.CrLf + "لطفا مجدد تلاش کنید"
+            TextBlockEnterApplication.Text = message
             'freeze input buttons for a while
             ' create a thread, and put the freeze/unfreeze logic there
             Dim t As New Thread(
@@ -142,10 +142,10 @@ Partial Public Class ConnectingWindow
         'show error when npassphrese is not set correctly
         TextBlockExitApplication.Text = TextBlockNameToText("TextBlockExitApplication")
         If (passphrase = "" OrElse passphrase.Length < 4) Then
-            Dim MatchFound As String = TextBlockNameToText("TextBlockExitApplication")
-            MatchFound += ControlChars.CrLf + ControlChars.CrLf + "لطفا رمز عبور را به درستی وارد کنید"
-            MatchFound += ControlChars.CrLf + "(حداقل 4 حرف/عدد)"
-            TextBlockExitApplication.Text = MatchFound
+            Dim message As String = TextBlockNameToText("TextBlockExitApplication")
+            message += ControlChars.CrLf + ControlChars.CrLf + "لطفا رمز عبور را به درستی وارد کنید"
+            message += ControlChars.CrLf + "(حداقل 4 حرف/عدد)"
+            TextBlockExitApplication.Text = message
             Return
         End If
         'read json config to verify the passphrase
@@ -158,17 +158,17 @@ Partial Public Class ConnectingWindow
             Try
                 'try to exit the app process
                 mainWindowObject.pingReductionEngine.ExitAppProcess(True)
-            Catch nal As NullReferenceException
-                mainWindowObject.pingReductionEngine.Log(GlobalVariables.errorDic(Utilities.SoftErrorType.AppExecutableNotFound) & " | " & nal.ToString)
+            Catch ex As NullReferenceException
+                mainWindowObject.pingReductionEngine.Log(GlobalVariables.errorDic(Utilities.SoftErrorType.AppExecutableNotFound) & " | " & ex.ToString)
             End Try
             'exit program
             Environment.Exit(0)
         Catch wrongPass As WrongAppPassphrase
             'wrong passphrase for app data json file
-            Dim MatchFound As String = TextBlockNameToText("TextBlockExitApplication")
-            MatchFound += ControlChars.CrLf + ControlChars.CrLf + "رمز عبور نادرست وارد شده است"
-            MatchFound += ControlChars.CrLf + "لطفا مجدد تلاش کنید"
-            TextBlockExitApplication.Text = MatchFound
+            Dim message As String = TextBlockNameToText("TextBlockExitApplication")
+            message += ControlChars.CrLf + ControlChars.CrLf + "رمز عبور نادرست وارد شده است"
+            message += ControlChars.CrLf + "لطفا مجدد تلاش کنید"
+            TextBlockExitApplication.Text = message
             'freeze input buttons for a while
             ' create a thread, and put the freeze/unfreeze logic there
             Dim t As New Thread(
@@ -201,11 +201,11 @@ Partial Public Class ConnectingWindow
         ' The loop makes at most five attempts (0 To 4). Only access-denied and missing-directory
         ' errors wait 200 ms and retry. Every other error ends the loop after one message, and so
         ' does the first successful write.
-        For iShuffle As Integer = 0 To 4
+        For attempt As Integer = 0 To 4
             Try
                 'write in to file
-                Using IoEngine As New StreamWriter(AppLockFilePath, False)
-                    IoEngine.WriteLine("1278")
+                Using writer As New StreamWriter(AppLockFilePath, False)
+                    writer.WriteLine("1278")
                 End Using
                 Exit For
                 'catch all possible errors
@@ -292,8 +292,7 @@ Partial Public Class ConnectingWindow
             ' NoUdpAcceleration TRUE" also matches, and it is rewritten as "bool NoUdpAcceleration
             ' false". Replace rewrites every match in the file, not only the first one.
             Dim TurboPattern = "bool\sNoUdpAcceleration\s(false|true)"
-            Dim m As Match = Regex.Match(FileContent, TurboPattern, RegexOptions.IgnoreCase)
-            If m.Success Then
+            If Regex.IsMatch(FileContent, TurboPattern, RegexOptions.IgnoreCase) Then
                 FileContent = Regex.Replace(FileContent, TurboPattern, "bool NoUdpAcceleration false", RegexOptions.IgnoreCase)
                 ' The StreamWriter replaces the whole file with the edited text.
                 Using sw As StreamWriter = New StreamWriter(SettingFileName)
@@ -332,8 +331,7 @@ Partial Public Class ConnectingWindow
             ' This is the same pattern as in the Checked handler, with the opposite value.
             ' Unchecking writes "NoUdpAcceleration true".
             Dim TurboPattern = "bool\sNoUdpAcceleration\s(false|true)"
-            Dim m As Match = Regex.Match(FileContent, TurboPattern, RegexOptions.IgnoreCase)
-            If m.Success Then
+            If Regex.IsMatch(FileContent, TurboPattern, RegexOptions.IgnoreCase) Then
                 FileContent = Regex.Replace(FileContent, TurboPattern, "bool NoUdpAcceleration true", RegexOptions.IgnoreCase)
                 Using sw As StreamWriter = New StreamWriter(SettingFileName)
                     sw.Write(FileContent)
@@ -416,7 +414,7 @@ Partial Public Class ConnectingWindow
         GridConnectionStatus.Visibility = Visibility.Visible
         TextBlockConnectionStatus.Text = TextBlockNameToText("TextBlockConnectionStatus")
     End Sub
-    Private Sub ComboBoxConnectionType_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles ComboBoxNetworkType.SelectionChanged
+    Private Sub ComboBoxNetworkType_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles ComboBoxNetworkType.SelectionChanged
         Try
             'show DNS addresses when the app is not locked
             If Not mainWindowObject.AppLocked Then
@@ -447,9 +445,9 @@ Partial Public Class ConnectingWindow
     ''' "acct" &amp; ".cfg" gives "C:\App\acct.cfg". It throws FileNotFoundException when the file
     ''' does not exist, and the Turbo Mode handlers rely on that.
     ''' </summary>
-    Public Function GetAppPath(appProcessName As String, fileExtenstion As String) As String
+    Public Function GetAppPath(fileName As String, fileExtension As String) As String
 
-        Dim SettingFileName = AppDomain.CurrentDomain.BaseDirectory & appProcessName & fileExtenstion
+        Dim SettingFileName = AppDomain.CurrentDomain.BaseDirectory & fileName & fileExtension
         If File.Exists(SettingFileName) Then
             Return SettingFileName
         Else
