@@ -14,23 +14,23 @@ Public Class ConnnectionStatusWindow
     Public Property inAppAfterMessages As New List(Of AppMessage)
     Public Property inAppAfterMessagesCount As Integer
     Private Property inAppMessageLink As String = ""
-    Private Property successfulConnectionNumber As Boolean = False
+    Private Property parallelConnectionCheckDone As Boolean = False
     Private Property retryShowed As Boolean = False
     Private Sub ConnnectionStatusWindow_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
         RestoreGUI()
     End Sub
     Private Sub RestoreGUI()
-        Dim TextBlockInformationMessage As String
-        TextBlockInformationMessage = "در صورت بروز مشکل در سرور متصل شده با استفاده از تکنولوژی "
-        TextBlockInformationMessage = TextBlockInformationMessage & vbCrLf & "تغییر هوشمند سرور به سرور دیگری متصل خواهید شد"
-        TextBlockInformationMessage = TextBlockInformationMessage & vbCrLf
-        TextBoxNote.Text = TextBlockInformationMessage
-        TextBlockInformationMessage = "از طریق گزینه اتصال مستقیم می توانید برنامه های مد نظر خود را از dorrevik استثنا کنید"
-        TextBlockInformationMessage = TextBlockInformationMessage + vbCrLf + " (و به صورت مستقیم به اینترنت وصل کنید (برای مثال برنامه های استریم"
-        TextBlockInformationMessage = TextBlockInformationMessage + vbCrLf + "شایان ذکر است که این روش برای تمامی برنامه ها جواب گو نیست. همچنین برای جدا سازی ترافیک"
-        TextBlockInformationMessage = TextBlockInformationMessage + vbCrLf + "مقاله مربوط به «حالت استریمر» در سایت را مطالعه کنید ،OBS برنامه"
+        Dim informationMessage As String
+        informationMessage = "در صورت بروز مشکل در سرور متصل شده با استفاده از تکنولوژی "
+        informationMessage = informationMessage & vbCrLf & "تغییر هوشمند سرور به سرور دیگری متصل خواهید شد"
+        informationMessage = informationMessage & vbCrLf
+        TextBoxNote.Text = informationMessage
+        informationMessage = "از طریق گزینه اتصال مستقیم می توانید برنامه های مد نظر خود را از dorrevik استثنا کنید"
+        informationMessage = informationMessage + vbCrLf + " (و به صورت مستقیم به اینترنت وصل کنید (برای مثال برنامه های استریم"
+        informationMessage = informationMessage + vbCrLf + "شایان ذکر است که این روش برای تمامی برنامه ها جواب گو نیست. همچنین برای جدا سازی ترافیک"
+        informationMessage = informationMessage + vbCrLf + "مقاله مربوط به «حالت استریمر» در سایت را مطالعه کنید ،OBS برنامه"
 
-        TextBlockDirectConnection.Text = TextBlockInformationMessage
+        TextBlockDirectConnection.Text = informationMessage
     End Sub
     Public Sub ImportEngine(ByRef mainWindowObject As MainWindow)
         Me.mainWindowObject = mainWindowObject
@@ -84,9 +84,9 @@ Public Class ConnnectionStatusWindow
             TextBoxRemainingCredit.Text = -1
         End If
 
-        ' Progress is tracked only until successfulConnectionNumber turns True;
+        ' Progress is tracked only until parallelConnectionCheckDone turns True;
         ' ParallelConnectionCheck sets it back to False.
-        If Not successfulConnectionNumber Then
+        If Not parallelConnectionCheckDone Then
             ' Any exception while building the progress text is swallowed, so a status refresh
             ' never throws from here.
             Try
@@ -113,7 +113,7 @@ Public Class ConnnectionStatusWindow
                     CardParallelConnectionStatus.Visibility = Visibility.Collapsed
                     ' Set before the timer thread starts, so later refreshes do not start another
                     ' one.
-                    successfulConnectionNumber = True
+                    parallelConnectionCheckDone = True
                     ' Waits 3 seconds off the UI thread, then hides the dialog on the UI thread
                     ' and moves on to the in-app messages.
                     Dim t As New System.Threading.Thread(Sub()
@@ -212,7 +212,7 @@ Public Class ConnnectionStatusWindow
                     Exit Do
                 End If
             Catch ex As NullReferenceException
-                mainWindowObject.pingReductionEngine.Log(errorDic(1) & " | " & ex.ToString)
+                mainWindowObject.pingReductionEngine.Log(errorDic(Utilities.SoftErrorType.AppExecutableNotFound) & " | " & ex.ToString)
                 System.Threading.Thread.Sleep(10)
                 Continue Do
             End Try
@@ -237,8 +237,8 @@ Public Class ConnnectionStatusWindow
             ' the system.
             Dim currentDate = TimeZoneInfo.ConvertTimeBySystemTimeZoneId(Now(), "Iran Standard Time")
             ' Added after the filter, so it is kept regardless of its type text.
-            Dim cheatMessage = New AppMessage(currentDate, "اشتراک تست", ".اشتراک تست بعد از ۱۰ دقیقه قطع خواهد شد", "inappafter", "", "")
-            inAppAfterMessages.Add(cheatMessage)
+            Dim testAccountMessage = New AppMessage(currentDate, "اشتراک تست", ".اشتراک تست بعد از ۱۰ دقیقه قطع خواهد شد", "inappafter", "", "")
+            inAppAfterMessages.Add(testAccountMessage)
         End If
         ' Starts at 1 because InAppAfterMessagesManagement shows item 0 itself; the OK handler
         ' continues from index 1.
@@ -269,7 +269,7 @@ Public Class ConnnectionStatusWindow
     End Sub
     Public Sub ParallelConnectionCheck()
         ' Resets the flag so SetConnectionStatus goes back to updating the connection count.
-        successfulConnectionNumber = False
+        parallelConnectionCheckDone = False
         Dim currentAccountSetting As AccountSetting = mainWindowObject.pingReductionEngine.configuredAccountSetting
         Dim message As String = "... در حال ایجاد کانکشن های موازی" & vbCrLf
         message &= "... منتظر باشید" & vbCrLf
@@ -287,10 +287,10 @@ Public Class ConnnectionStatusWindow
     ''' </summary>
     Public Sub ButtonParallelConnectionStatusOk_Click() Handles ButtonParallelConnectionStatusOk.Click
         GridParallelConnectionStatus.Visibility = Visibility.Collapsed
-        successfulConnectionNumber = True
+        parallelConnectionCheckDone = True
         DialogHostMessageInAppAfter.IsOpen = False
-        Call mainWindowObject.transitionerSlideConnnectionStatus.InAppAfterMessagesRetrive()
-        Call mainWindowObject.transitionerSlideConnnectionStatus.InAppAfterMessagesManagement()
+        Call InAppAfterMessagesRetrive()
+        Call InAppAfterMessagesManagement()
     End Sub
     Public Sub ButtonInAppAfterMessageOk_Click(sender As Object, e As RoutedEventArgs) Handles ButtonInAppAfterMessageOk.Click
         DialogHostMessageInAppAfter.IsOpen = False
