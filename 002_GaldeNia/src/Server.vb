@@ -75,22 +75,22 @@ Public Class Server
         Me.serverCountInterval = countInterval
     End Sub
 
-    Private Function CheckTCPPort(ByVal sIPAdress As String, ByVal iPort As Integer, Optional ByVal iTimeout As Integer = 3000)
+    Private Function CheckTCPPort(ByVal sIPAddress As String, ByVal iPort As Integer, Optional ByVal iTimeout As Integer = 3000)
         ' InterNetwork limits the probe to IPv4.
-        Dim TCPScaner As System.Net.Sockets.Socket = New System.Net.Sockets.Socket(System.Net.Sockets.AddressFamily.InterNetwork, System.Net.Sockets.SocketType.Stream, System.Net.Sockets.ProtocolType.Tcp)
-        Dim AsyncResultTCPScaner As IAsyncResult = TCPScaner.BeginConnect(sIPAdress, iPort, Nothing, Nothing)
-        If Not AsyncResultTCPScaner.AsyncWaitHandle.WaitOne(iTimeout, True) Then
-            TCPScaner.Close()
+        Dim TCPScanner As System.Net.Sockets.Socket = New System.Net.Sockets.Socket(System.Net.Sockets.AddressFamily.InterNetwork, System.Net.Sockets.SocketType.Stream, System.Net.Sockets.ProtocolType.Tcp)
+        Dim AsyncResultTCPScanner As IAsyncResult = TCPScanner.BeginConnect(sIPAddress, iPort, Nothing, Nothing)
+        If Not AsyncResultTCPScanner.AsyncWaitHandle.WaitOne(iTimeout, True) Then
+            TCPScanner.Close()
             Return False
         Else
             Try
                 ' EndConnect throws when the connection is refused, which is reported as False.
-                TCPScaner.EndConnect(AsyncResultTCPScaner)
+                TCPScanner.EndConnect(AsyncResultTCPScanner)
                 Return True
             Catch ex As Exception
                 Return False
             Finally
-                TCPScaner.Close()
+                TCPScanner.Close()
             End Try
         End If
     End Function
@@ -98,15 +98,15 @@ Public Class Server
     Public Property port As String
         Get
             Dim rnd = New Random
-            Dim portList = New List(Of String)
+            Dim portsToProbe = New List(Of String)
             ' Probing works on a copy so removals never shrink the stored portList.
             For Each _port In Me.portList
-                portList.Add(_port)
+                portsToProbe.Add(_port)
             Next
             ' Probing stops when one port is left, and that port is returned unchecked, so an
-            ' all-closed list still yields a port. An empty list makes portList(0) throw.
-            While portList.Count > 1
-                Dim candidatePort = portList(rnd.Next(0, portList.Count))
+            ' all-closed list still yields a port. An empty list makes portsToProbe(0) throw.
+            While portsToProbe.Count > 1
+                Dim candidatePort = portsToProbe(rnd.Next(0, portsToProbe.Count))
                 ' Each probe waits up to 1000 ms, so n ports can block the caller for about n-1
                 ' seconds.
                 If CheckTCPPort(address, candidatePort, 1000) Then
@@ -114,15 +114,14 @@ Public Class Server
                 Else
                     ' Remove drops only the first matching entry, so a duplicated port can be
                     ' probed again.
-                    portList.Remove(candidatePort)
+                    portsToProbe.Remove(candidatePort)
                 End If
             End While
-            Return portList(0)
+            Return portsToProbe(0)
         End Get
         Set(ByVal value As String)
             ' "80,443" becomes {"80","443"}. Entries are not trimmed.
-            Dim portList = value.Split(",")
-            Me.portList = portList.ToList()
+            Me.portList = value.Split(",").ToList()
         End Set
     End Property
 End Class
