@@ -23,12 +23,12 @@ Module Route
         out.Append(bar & vbCrLf & "IPv4 Route Table" & vbCrLf & bar & "Active Routes:" & vbCrLf)
         out.Append("Network Destination        Netmask          Gateway       Interface  Metric" & vbCrLf)
         For Each row In File.ReadAllLines("/proc/net/route").Skip(1)
-            Dim f = row.Split({vbTab, " "c}, StringSplitOptions.RemoveEmptyEntries)
-            Dim nic = nics.FirstOrDefault(Function(n) n.Name = f(0))
+            Dim fields = row.Split({vbTab, " "c}, StringSplitOptions.RemoveEmptyEntries)
+            Dim nic = nics.FirstOrDefault(Function(n) n.Name = fields(0))
             Dim address = If(nic Is Nothing, Nothing, nic.GetIPProperties().UnicastAddresses.FirstOrDefault(Function(a) a.Address.AddressFamily = AddressFamily.InterNetwork))
             If address Is Nothing Then Continue For
-            Dim gateway = HexAddress(f(2))
-            out.Append(HexAddress(f(1)).PadLeft(17) & HexAddress(f(7)).PadLeft(17) & If(gateway = "0.0.0.0", "On-link", gateway).PadLeft(16) & address.Address.ToString.PadLeft(16) & f(6).PadLeft(7) & vbCrLf)
+            Dim gateway = HexAddress(fields(2))
+            out.Append(HexAddress(fields(1)).PadLeft(17) & HexAddress(fields(7)).PadLeft(17) & If(gateway = "0.0.0.0", "On-link", gateway).PadLeft(16) & address.Address.ToString.PadLeft(16) & fields(6).PadLeft(7) & vbCrLf)
         Next
         Console.Out.Write(out.ToString & bar)
         Return 0
